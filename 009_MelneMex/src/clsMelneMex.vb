@@ -1,0 +1,323 @@
+Imports MUGPDAIFImportUI
+''' <summary>
+''' Plug-in wrapper that stores the caller's connection, login and record identifiers and hands them
+''' to a new frmFingerImport on each Display call. The only values copied back from the form are the
+''' image, the image type and the finger name.
+''' </summary>
+Public Class clsMelneMex
+    Inherits clsIFImportUI
+    Private m_sCommURL As String
+    Private m_sSQLServer As String
+    Private m_sDSN As String
+    Private m_sDBUserName As String
+    Private m_sDBPassword As String
+    Private m_sSite As String
+    Private m_sSI_ID As String
+    Private m_sUserName As String
+    Private m_sPassword As String
+    Private m_sTop_D_ID As String
+    Private m_sParent_D_ID As String
+    Private m_sD_ID As String
+    Private m_sTop_R_ID As String
+    Private m_sParent_R_ID As String
+    Private m_sR_ID As String
+    Private m_sF_ID As String
+    Private m_sFI_ID As String
+    ''' <summary>
+    ''' Default False: unless the caller opts in, Display never copies the captured image back, even
+    ''' when the dialog succeeds.
+    ''' </summary>
+    Private m_bReturnImageByteArrayToCaller As Boolean = False
+    ''' <summary>
+    ''' Stays Nothing until a Display call succeeds with ReturnImageByteArrayToCaller set. After a
+    ''' failed or non-returning call it keeps whatever value it held before.
+    ''' </summary>
+    Private m_oImageByteArray() As Byte
+    ''' <summary>
+    ''' These defaults are what the form receives if the caller never sets them. Finger starts as ""
+    ''' so the form is given an empty string rather than Nothing.
+    ''' </summary>
+    Private m_eImageType As RENSAFENImageType = RENSAFENImageType.Compressed
+    Private m_sFinger As String = ""
+    Private m_bCompress As Boolean = True
+    Private m_bLocal As Boolean = False
+    Private m_bLimitFingers As Boolean = False
+    Private m_sLimitedFingers() As String
+    Private m_iNumLimitedFingers As Integer = 0
+    Public Overrides Property CommURL() As String
+        Get
+            CommURL = m_sCommURL
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sCommURL = Newvalue
+        End Set
+    End Property
+    Public Overrides Property SQLServer() As String
+        Get
+            SQLServer = m_sSQLServer
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sSQLServer = Newvalue
+        End Set
+    End Property
+    Public Overrides Property DSN() As String
+        Get
+            DSN = m_sDSN
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sDSN = Newvalue
+        End Set
+    End Property
+    Public Overrides Property DBUserName() As String
+        Get
+            DBUserName = m_sDBUserName
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sDBUserName = Newvalue
+        End Set
+    End Property
+    Public Overrides Property DBPassword() As String
+        Get
+            DBPassword = m_sDBPassword
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sDBPassword = Newvalue
+        End Set
+    End Property
+    Public Overrides Property Site() As String
+        Get
+            Site = m_sSite
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sSite = Newvalue
+        End Set
+    End Property
+    Public Overrides Property SI_ID() As String
+        Get
+            SI_ID = m_sSI_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sSI_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property UserName() As String
+        Get
+            UserName = m_sUserName
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sUserName = Newvalue
+        End Set
+    End Property
+    Public Overrides Property Password() As String
+        Get
+            Password = m_sPassword
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sPassword = Newvalue
+        End Set
+    End Property
+    Public Overrides Property Top_D_ID() As String
+        Get
+            Top_D_ID = m_sTop_D_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sTop_D_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property Parent_D_ID() As String
+        Get
+            Parent_D_ID = m_sParent_D_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sParent_D_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property D_ID() As String
+        Get
+            D_ID = m_sD_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sD_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property Top_R_ID() As String
+        Get
+            Top_R_ID = m_sTop_R_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sTop_R_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property Parent_R_ID() As String
+        Get
+            Parent_R_ID = m_sParent_R_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sParent_R_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property R_ID() As String
+        Get
+            R_ID = m_sR_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sR_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property F_ID() As String
+        Get
+            F_ID = m_sF_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sF_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property FI_ID() As String
+        Get
+            FI_ID = m_sFI_ID
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sFI_ID = Newvalue
+        End Set
+    End Property
+    Public Overrides Property ReturnImageByteArrayToCaller() As Boolean
+        Get
+            ReturnImageByteArrayToCaller = m_bReturnImageByteArrayToCaller
+        End Get
+        Set(ByVal Newvalue As Boolean)
+            m_bReturnImageByteArrayToCaller = Newvalue
+        End Set
+    End Property
+    Public Overrides Property ImageByteArray() As Byte()
+        Get
+            ImageByteArray = m_oImageByteArray
+        End Get
+        Set(ByVal Newvalue As Byte())
+            m_oImageByteArray = Newvalue
+        End Set
+    End Property
+    Public Overrides Property ImageType() As RENSAFENImageType
+        Get
+            ImageType = m_eImageType
+        End Get
+        Set(ByVal Newvalue As RENSAFENImageType)
+            m_eImageType = Newvalue
+        End Set
+    End Property
+    Public Overrides Property Compress() As Boolean
+        Get
+            Compress = m_bCompress
+        End Get
+        Set(ByVal Newvalue As Boolean)
+            m_bCompress = Newvalue
+        End Set
+    End Property
+    Public Overrides Property Local() As Boolean
+        Get
+            Local = m_bLocal
+        End Get
+        Set(ByVal Newvalue As Boolean)
+            m_bLocal = Newvalue
+        End Set
+    End Property
+    ''' <summary>
+    ''' Reads always return False and the setter discards the value, so setting this property has no
+    ''' effect on this plug-in.
+    ''' </summary>
+    Public Overrides Property KeepAlive() As Boolean
+        Get
+            KeepAlive = False
+        End Get
+        Set(ByVal Newvalue As Boolean)
+
+        End Set
+    End Property
+    Public Overrides Property Finger() As String
+        Get
+            Finger = m_sFinger
+        End Get
+        Set(ByVal Newvalue As String)
+            m_sFinger = Newvalue
+        End Set
+    End Property
+    Public Overrides Property LimitFingers() As Boolean
+        Get
+            LimitFingers = m_bLimitFingers
+        End Get
+        Set(ByVal Newvalue As Boolean)
+            m_bLimitFingers = Newvalue
+        End Set
+    End Property
+    Public Overrides Property LimitedFingers() As String()
+        Get
+            LimitedFingers = m_sLimitedFingers
+        End Get
+        Set(ByVal Newvalue As String())
+            m_sLimitedFingers = Newvalue
+        End Set
+    End Property
+    Public Overrides Property NumLimitedFingers() As Integer
+        Get
+            NumLimitedFingers = m_iNumLimitedFingers
+        End Get
+        Set(ByVal Newvalue As Integer)
+            m_iNumLimitedFingers = Newvalue
+        End Set
+    End Property
+    ''' <summary>
+    ''' Returns the dialog's own result. A new form is created on every call, so nothing carries
+    ''' over between calls except the fields of this class.
+    ''' </summary>
+    Public Overrides Function Display() As Boolean
+        Dim oForm As frmFingerImport
+        Dim bRetVal As Boolean
+        Dim bSuccess As Boolean
+        oForm = New frmFingerImport
+        bRetVal = True
+        With oForm
+            ' Every setting is assigned before .Display(). Anything assigned after that call
+            ' returns could not affect the dialog it ran.
+            .CommURL = m_sCommURL
+            .SQLServer = m_sSQLServer
+            .DSN = m_sDSN
+            .DBUserName = m_sDBUserName
+            .DBPassword = m_sDBPassword
+            .UserName = m_sUserName
+            .Password = m_sPassword
+            .Site = m_sSite
+            .SI_ID = m_sSI_ID
+            .Top_D_ID = m_sTop_D_ID
+            .Parent_D_ID = m_sParent_D_ID
+            .D_ID = m_sD_ID
+            .Top_R_ID = m_sTop_R_ID
+            .Parent_R_ID = m_sParent_R_ID
+            .R_ID = m_sR_ID
+            .F_ID = m_sF_ID
+            .FI_ID = m_sFI_ID
+            .ReturnImageByteArrayToCaller = m_bReturnImageByteArrayToCaller
+            ' ImageType and Finger are sent in as well as read back. When the copy-back below is
+            ' skipped, the caller still sees the values it supplied.
+            .ImageType = m_eImageType
+            .Compress = m_bCompress
+            .Local = m_bLocal
+            .Finger = m_sFinger
+            bSuccess = .Display()
+            ' Both flags are Boolean, so And here is a plain logical test. Copy-back happens only
+            ' when the caller asked for it and the dialog reported success. For example,
+            ' ReturnImageByteArrayToCaller = True with a failed dialog leaves all three fields
+            ' unchanged.
+            If m_bReturnImageByteArrayToCaller And bSuccess Then
+                m_oImageByteArray = .ImageByteArray
+                m_eImageType = .ImageType
+                m_sFinger = .Finger
+            End If
+        End With
+        Display = bSuccess
+    End Function
+    ''' <summary>
+    ''' Always returns 0.
+    ''' </summary>
+    Public Overrides Function DeInit() As Integer
+        DeInit = 0
+    End Function
+End Class

@@ -1,0 +1,54 @@
+Imports System.Windows.Forms
+
+
+Public Class clsJalmeLio
+
+    Dim m_frmDisplayStatus As New frmDisplayStatus
+
+    Dim m_bFormShown As Boolean = False
+
+    Public Sub DisplayStatus(ByVal sCaption As String, ByVal sStatus As String)
+
+        m_frmDisplayStatus.SetCaption(sCaption)
+        m_frmDisplayStatus.SetStatus(sStatus)
+
+        ' Centre only on the first display; later calls keep the position until HideStatus clears
+        ' the flag.
+        If m_bFormShown = False Then
+
+            m_frmDisplayStatus.Show()
+
+            Dim lLeft As Long
+            Dim lTop As Long
+
+            ' The division gives a Double that is rounded into Long, e.g. (240 - 150) / 2 = 45.
+            lLeft = (Screen.PrimaryScreen.WorkingArea.Width - m_frmDisplayStatus.Width) / 2
+            lTop = (Screen.PrimaryScreen.WorkingArea.Height - m_frmDisplayStatus.Height) / 2
+
+            ' Clamp so a form larger than the working area keeps its top-left edge on screen.
+            If lLeft < 0 Then lLeft = 0
+            m_frmDisplayStatus.Left = lLeft
+
+            If lTop < 0 Then lTop = 0
+            m_frmDisplayStatus.Top = lTop
+
+        End If
+
+        ' Process pending messages so the new text paints before the caller continues.
+        Application.DoEvents()
+
+        m_bFormShown = True
+
+    End Sub
+
+    Public Sub HideStatus()
+
+        If m_bFormShown = True Then
+            m_frmDisplayStatus.Hide()
+            m_bFormShown = False
+        End If
+
+    End Sub
+
+
+End Class

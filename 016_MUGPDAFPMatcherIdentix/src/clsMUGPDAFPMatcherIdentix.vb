@@ -1,0 +1,259 @@
+Imports DSVII_IdentixFPConverterWrapper
+
+Public Class clsMUGPDAFPMatcherIdentix
+    Inherits MUGPDAIFFPMatcher.clsIFFPMatcher
+
+    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+    Private m_sLastError As String
+    Private m_oIdentixFPConverter As sdIdentixFPConverter = New sdIdentixFPConverter
+    Private m_oFPTemplate() As Byte
+    Private m_bFingerEnrolled As Boolean = False
+    Private m_iMatchThreshold As Int32 = 200
+    Private m_bDisplayScore As Boolean = False
+
+    Public Function LastError() As String
+        Return m_sLastError
+    End Function
+
+    Public Sub New()
+        Dim oConfig As LordaRel.clsConfig
+        Dim iReturn As Int32
+
+        oConfig = New LordaRel.clsConfig()
+        iReturn = oConfig.LoadConfiguration(m_sPath & "MUGPDAWkst.ini")
+        ' On a read failure the defaults stay in force: threshold 200 and no score display.
+        If iReturn <> 0 Then
+            MsgBox("Error reading configuration.  Please check configuration." & vbCrLf & oConfig.LastError(), MsgBoxStyle.OkOnly, "FPMatcherIdentix")
+        Else
+            ' An empty setting keeps the default. A non-numeric value raises an error out of the
+            ' constructor.
+            If oConfig.FPMatchThreshold <> "" Then
+                m_iMatchThreshold = CType(oConfig.FPMatchThreshold, Int32)
+            End If
+            m_bDisplayScore = oConfig.FPDisplayScore
+        End If
+    End Sub
+
+    Public Function InitMatcher() As Int32
+        Return 0
+    End Function
+
+    Public Function EnrollFingerFromFile(ByVal sFileName As String) As Int32
+        Dim iError As Int32
+
+        ' Every Exit Function and the error handler fall through with this 1. Only reaching Return
+        ' 0 reports success.
+        EnrollFingerFromFile = 1
+
+        On Error GoTo HandleErr
+
+        If IsSoftwareLicensed() = False Then
+            Exit Function
+        End If
+
+        ' The flag is cleared first, so a failed enrol leaves no template usable for writing or
+        ' verifying.
+        m_bFingerEnrolled = False
+
+        iError = MakeTemplate(sFileName, m_oFPTemplate)
+        If iError <> 0 Then
+            m_sLastError = "Error enrolling: " & m_sLastError
+            Exit Function
+        Else
+            ' MakeTemplate also clears the flag, so it is set only after a template was produced.
+            m_bFingerEnrolled = True
+        End If
+
+        Return 0
+
+HandleErr:
+        m_sLastError = "Error (clsMUGPDAIdentix.EnrollFingerFromFile): " & CStr(Err.Number) & " - " & Err.Description
+
+    End Function
+
+    Public Function LoadTemplateFromFile(ByVal sFileName As String) As Integer
+        Dim oFS As System.IO.FileStream
+
+        LoadTemplateFromFile = 1
+
+        On Error GoTo HandleErr
+
+        If IsSoftwareLicensed() = False Then
+            Exit Function
+        End If
+
+        m_bFingerEnrolled = False
+
+        If System.IO.File.Exists(sFileName) = False Then
+            m_sLastError = "Template File does not exist to load - " & sFileName & "."
+            Exit Function
+        End If
+
+        oFS = System.IO.File.OpenRead(sFileName)
+        ' VB sizes arrays by upper bound. A 400-byte file gives indices 0 to 399, and an empty
+        ' file gives a zero-length array.
+        ReDim m_oFPTemplate(oFS.Length - 1)
+        oFS.Read(m_oFPTemplate, 0, oFS.Length)
+        oFS.Close()
+
+        m_bFingerEnrolled = True
+
+        Return 0
+
+HandleErr:
+        m_sLastError = "Error (clsMUGPDAIdentix.LoadTemplateFromFile): " & CStr(Err.Number) & " - " & Err.Description
+
+    End Function
+
+    Public Function WriteTemplateToFile(ByVal sFileName As String) As Integer
+        Dim oFS As System.IO.FileStream
+
+        WriteTemplateToFile = 1
+
+        On Error GoTo HandleErr
+
+        If IsSoftwareLicensed() = False Then
+            Exit Function
+        End If
+        If m_bFingerEnrolled = False Then
+            m_sLastError = "Finger must be enrolled before template can be written to file."
+            Exit Function
+        End If
+
+        ' Any existing file is removed so the written template fully replaces it.
+        If System.IO.File.Exists(sFileName) Then
+            System.IO.File.Delete(sFileName)
+        End If
+        oFS = System.IO.File.Create(sFileName)
+        oFS.Write(m_oFPTemplate, 0, m_oFPTemplate.Length)
+        oFS.Close()
+
+        Return 0
+
+HandleErr:
+        m_sLastError = "Error (clsMUGPDAIdentix.WriteTemplateToFile): " & CStr(Err.Number) & " - " & Err.Description
+
+    End Function
+
+    Public Function VerifyFingerFromFile(ByVal sFileName As String, ByRef bMatch As Boolean) As Int32
+        Dim iMatchScore As Int32
+        Dim iError As Int32
+        Dim oImageTemplate As Object = Nothing
+
+        VerifyFingerFromFile = 1
+
+        On Error GoTo HandleErr
+
+        If IsSoftwareLicensed() = False Then
+            Exit Function
+        End If
+        If m_bFingerEnrolled = False Then
+            m_sLastError = "Finger must be enrolled before verification takes place."
+            Exit Function
+        End If
+
+        iError = MakeTemplate(sFileName, oImageTemplate)
+        If iError <> 0 Then
+            m_sLastError = "Error enrolling: " & m_sLastError
+            Exit Function
+        End If
+
+        iMatchScore = m_oIdentixFPConverter.MatchIdentixFpTemplates(m_oFPTemplate, oImageTemplate)
+        bMatch = IsMatch(iMatchScore)
+
+        Return 0
+
+HandleErr:
+        m_sLastError = "Error (clsMUGPDAIdentix.VerifyFingerFromFile): " & CStr(Err.Number) & " - " & Err.Description
+
+    End Function
+
+    Public Function VerifyTemplatesFromFiles(ByVal sFileName1 As String, ByVal sFileName2 As String, ByRef bMatch As Boolean) As Integer
+        Dim iError As Integer
+        Dim iMatchScore As Int32
+        Dim oTempTemplate() As Byte
+
+        VerifyTemplatesFromFiles = 1
+
+        On Error GoTo HandleErr
+
+        If IsSoftwareLicensed() = False Then
+            Exit Function
+        End If
+        iError = LoadTemplateFromFile(sFileName1)
+        If iError <> 0 Then
+            ' LoadTemplateFromFile has already set the error text.
+            Exit Function
+        End If
+        ' ReDim in the next load allocates a new array, so this reference keeps the first file's
+        ' bytes. After the call, the second file's template stays loaded as the enrolled one.
+        oTempTemplate = m_oFPTemplate
+        iError = LoadTemplateFromFile(sFileName2)
+        If iError <> 0 Then
+            Exit Function
+        End If
+
+        iMatchScore = m_oIdentixFPConverter.MatchIdentixFpTemplates(m_oFPTemplate, oTempTemplate)
+        bMatch = IsMatch(iMatchScore)
+
+        Return 0
+
+HandleErr:
+        m_sLastError = "Error (clsMUGPDAIdentix.VerifyTemplatesFromFiles): " & CStr(Err.Number) & " - " & Err.Description
+
+    End Function
+
+    Private Function IsSoftwareLicensed() As Boolean
+        ' Only the value 1 counts as licensed. The message is left for the caller's LastError.
+        If m_oIdentixFPConverter.SoftwareLicensed = 1 Then
+            IsSoftwareLicensed = True
+        Else
+            m_sLastError = "Identix fingerprint matching software is not licensed on this unit."
+            IsSoftwareLicensed = False
+        End If
+    End Function
+
+    Private Function MakeTemplate(ByVal sFileName As String, ByRef oFPTemplate As Object) As Integer
+        MakeTemplate = 1
+
+        On Error GoTo HandleErr
+
+        If IsSoftwareLicensed() = False Then
+            Exit Function
+        End If
+
+        m_bFingerEnrolled = False
+
+        If System.IO.File.Exists(sFileName) = False Then
+            m_sLastError = "Image File does not exist for enroll - " & sFileName & "."
+            Exit Function
+        End If
+
+        oFPTemplate = m_oIdentixFPConverter.EncodeIdentixFpTemplateFromFile(sFileName)
+
+        Return 0
+
+HandleErr:
+        m_sLastError = "Error (clsMUGPDAIdentix.MakeTemplate): " & CStr(Err.Number) & " - " & Err.Description
+
+    End Function
+
+    Private Function IsMatch(ByVal iScore As Int32) As Boolean
+        Dim bMatch As Boolean
+
+        ' This box blocks on every comparison until dismissed.
+        If m_bDisplayScore = True Then
+            MsgBox("Score: " & iScore.ToString, MsgBoxStyle.OkOnly, "Display Score")
+        End If
+        ' A score equal to the threshold counts as a match. With 200, a score of 200 matches and
+        ' 199 does not.
+        If iScore >= m_iMatchThreshold Then
+            bMatch = True
+        Else
+            bMatch = False
+        End If
+
+        Return bMatch
+    End Function
+
+End Class
