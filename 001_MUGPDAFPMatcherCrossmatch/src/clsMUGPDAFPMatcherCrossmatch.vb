@@ -65,7 +65,7 @@ Public Class clsMUGPDAFPMatcherCrossmatch
     Public Sub New()
 
         ' Get path of executing assembly - this is also where we assume the configuration file will be located
-        m_sPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly.GetName.CodeBase) & "\"
+        m_sPath = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) & Path.DirectorySeparatorChar
 
         m_bFingerEnrolled = False
         ' These defaults stay in force if the configuration cannot be read, because the

@@ -20,7 +20,7 @@ Public Class clsMUGPDAFPMatcherDWPFP
 #End Region
 
 #Region " Class Level Variables "
-    Private m_sPath As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly.GetName.CodeBase) & "\"
+    Private m_sPath As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) & Path.DirectorySeparatorChar
     Private m_sLastError As String
     Private m_sFPTemplate As String
     Private m_iMaxTemplateSize As Integer

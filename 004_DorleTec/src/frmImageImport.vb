@@ -31,7 +31,7 @@ Public Class frmImageImport
     'parameters passed from the interface library
     'if more properties are needed add to this region.
     'these are general so most calls can use the same session
-    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & System.IO.Path.DirectorySeparatorChar
     ''' <summary>
     ''' Base path with no extension. ".bmp", ".&lt;type&gt;" and ".&lt;type&gt;.cmp" are appended to
     ''' it, so every working file lives beside the executing assembly.

@@ -37,7 +37,7 @@ Public Class clsMUGPDAFPQualityCheck
         sLocalDir = fi.DirectoryName
         ' The temporary file has a fixed name beside the source, e.g. C:\scans\a.tif gives
         ' C:\scans\qcfc2bp.bmp, so calls on one directory share it.
-        sBmpFile = sLocalDir & "\qcfc2bp.bmp"
+        sBmpFile = Path.Combine(sLocalDir, "qcfc2bp.bmp")
 
         sErrMsg = ""
         ReDim abyError(256)

@@ -15,7 +15,7 @@ Partial Public Class frmFingerImport
     ''' <summary>
     ''' Working folder is the directory of the running assembly. Every image file is written here.
     ''' </summary>
-    Private m_sPath As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+    Private m_sPath As String = IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & IO.Path.DirectorySeparatorChar
     ''' <summary>
     ''' Base name without extension. ".bmp", the converted extension and ".cmp" are appended to it.
     ''' </summary>

@@ -6,7 +6,7 @@ Public Class clsImportUI
   ''' The folder of this assembly's code base, with a trailing backslash so a file name can be
   ''' appended directly.
   ''' </summary>
-  Private m_sPath As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+  Private m_sPath As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) & Path.DirectorySeparatorChar
   Private m_oDevice As New LordaRel.clsDevice
 
   ''' <summary>

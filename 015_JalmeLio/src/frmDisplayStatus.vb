@@ -1,6 +1,6 @@
 Partial Public Class frmDisplayStatus
 
-    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & System.IO.Path.DirectorySeparatorChar
     Private m_oDevice As New LordaRel.clsDevice
 
     Public Sub New()
@@ -34,7 +34,7 @@ Partial Public Class frmDisplayStatus
         Dim lResultWidth As Long
         Dim lResultHeight As Long
 
-        Dim oRENSAFENDisplayForm As New RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        Dim oRENSAFENDisplayForm As New MUGPDADisplayForm.clsMUGPDADisplayForm
 
         ' Arguments go Y before X and height before width; swapping them transposes the layout.
         oRENSAFENDisplayForm.GetWorkingDimensions(Me, lOffsetY, lOffsetX, lResultHeight, lResultWidth, Nothing)

@@ -3,7 +3,7 @@ Imports DSVII_IdentixFPConverterWrapper
 Public Class clsMUGPDAFPMatcherIdentix
     Inherits MUGPDAIFFPMatcher.clsIFFPMatcher
 
-    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & System.IO.Path.DirectorySeparatorChar
     Private m_sLastError As String
     Private m_oIdentixFPConverter As sdIdentixFPConverter = New sdIdentixFPConverter
     Private m_oFPTemplate() As Byte

@@ -10,7 +10,7 @@ Public Class clsMUGPDAFPMatcher
     ''' The configuration file is looked up beside this assembly. The trailing backslash lets a file
     ''' name be appended directly.
     ''' </summary>
-    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) & "\"
+    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & System.IO.Path.DirectorySeparatorChar
     Private m_oIFFPMatcher As clsIFFPMatcher
     Private m_bInited As Boolean = False
     Private m_sLastError As String

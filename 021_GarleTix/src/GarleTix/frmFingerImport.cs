@@ -41,7 +41,7 @@ namespace GarleTix
         /// Folder of the running assembly with a trailing backslash; the config and image files are
         /// built from it.
         /// </summary>
-        private string m_sPath = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\";
+        private string m_sPath = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + System.IO.Path.DirectorySeparatorChar;
         private string m_sSymbolFingerFileName = "SymbolFinger.bmp";
         /// <summary>
         /// Base path without extension; ".bmp", ".&lt;type&gt;" and ".&lt;type&gt;.cmp" are

@@ -77,7 +77,7 @@ namespace GarleTix
 		/// <summary>
 		/// The working files live in the executable's directory.
 		/// </summary>
-		private string		m_sPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase) + "\\";
+		private string		m_sPath = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) + System.IO.Path.DirectorySeparatorChar;
 		private string		m_sSymbolFingerFileName = "SymbolFinger.bmp";
 		private string		m_sFileName;
 		public string		m_sTop_R_ID = "";

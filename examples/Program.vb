@@ -1,0 +1,17 @@
+''' <summary>
+''' One short command for each library job: Examples.exe COMMAND [arguments].
+''' </summary>
+Module Program
+
+    Function Main(ByVal args() As String) As Integer
+        Dim sCommand As String = ""
+        If args.Length > 0 Then sCommand = args(0)
+        Select Case sCommand
+            Case "status" : Return Foundation.Status()
+            Case Else
+                Console.WriteLine("Examples.exe COMMAND: status")
+                Return 2
+        End Select
+    End Function
+
+End Module

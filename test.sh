@@ -1,0 +1,16 @@
+#!/usr/bin/env bash
+# Builds, then runs the xunit tests (tests/vb and tests/cs) under Xvfb with Mono.
+# Ends with a line "N passed, N failed".
+set -u
+cd "$(dirname "$0")"
+bash build.sh || exit 1
+runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
+assemblies=$(cd bin && ls Tests.VB.dll Tests.CS.dll 2>/dev/null)
+rm -f test-results.xml
+(cd bin && timeout 2400 xvfb-run -a mono "$runner" $assemblies -parallel none -noshadow -xml ../test-results.xml "$@")
+rc=$?
+count() { grep -o "<assembly [^>]*" test-results.xml 2>/dev/null | grep -o " $1=\"[0-9]*\"" | grep -o '[0-9]*' | awk '{n += $1} END {print n + 0}'; }
+passed=$(count passed)
+failed=$(( $(count failed) + $(count errors) ))
+echo "${passed:-0} passed, ${failed:-0} failed"
+[ "$rc" -eq 0 ] && [ "${failed:-0}" -eq 0 ] && [ -s test-results.xml ]
