@@ -1,6 +1,6 @@
 Option Explicit On
 
-Imports RENSAFENCommXML
+Imports MUGPDACommXML
 Imports RENSAFENRecord
 Imports RENSAFENLinkedList
 
@@ -291,7 +291,7 @@ Public Class clsDranoBex
         Dim lDisabled As Long
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lColIndex As Long
         Dim sPrompt As String
         Dim lPrompt_Index As Long
@@ -326,7 +326,7 @@ Public Class clsDranoBex
 
         clsCommParam = New clsCommDBParam("D_ID", 0, False, m_sD_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -399,7 +399,7 @@ Public Class clsDranoBex
 
         clsCommParam = New clsCommDBParam("D_ID", 0, False, m_sD_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -574,7 +574,7 @@ Public Class clsDranoBex
 
         clsCommParam = New clsCommDBParam("D_ID", 0, False, m_sD_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -681,7 +681,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lUBColumns As Long
         Dim lColIndex As Long
         Dim lReturn As Integer
@@ -714,7 +714,7 @@ ProcError:
         ColCollection.Add(clsCommParam)
         clsCommParam = New clsCommDBParam("R_ID", 2, False, m_sR_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -811,7 +811,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lUBColumns As Long
         Dim lColIndex As Long
         Dim lReturn As Integer
@@ -839,7 +839,7 @@ ProcError:
         ColCollection.Add(clsCommParam)
         clsCommParam = New clsCommDBParam("R_ID", 2, False, m_sR_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -922,7 +922,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lUBColumns As Long
         Dim lColIndex As Long
         Dim lReturn As Integer
@@ -950,7 +950,7 @@ ProcError:
         ColCollection.Add(clsCommParam)
         clsCommParam = New clsCommDBParam("R_ID", 2, False, m_sR_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -1055,7 +1055,7 @@ ProcError:
 
         Dim sC_ID As String
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
         Dim ColCollection As Collection
         Dim lNumColumns As Long
@@ -1065,7 +1065,7 @@ ProcError:
 
         clsCommParam = New clsCommDBParam("FI_ID", 0, False, FI_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -1127,7 +1127,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lUBColumns As Long
         Dim lReturn As Integer
 
@@ -1153,7 +1153,7 @@ ProcError:
         ColCollection.Add(clsCommParam)
         clsCommParam = New clsCommDBParam("Parent_R_ID", 2, False, m_sParent_R_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -1187,7 +1187,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lUBColumns As Long
         Dim lReturn As Integer
 
@@ -1212,7 +1212,7 @@ ProcError:
         ColCollection.Add(clsCommParam)
         clsCommParam = New clsCommDBParam("Parent_R_ID", 2, False, m_sParent_R_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -1323,7 +1323,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
 
         PreFill = 1
@@ -1351,7 +1351,7 @@ ProcError:
         ColCollection.Add(clsCommParam)
         clsCommParam = New clsCommDBParam("D_ID", 7, False, m_sD_ID, vbNullString)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -1384,7 +1384,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
 
         PostFill = 1
@@ -1413,7 +1413,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("D_ID", 7, False, m_sD_ID, vbNullString)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -1452,7 +1452,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
         Dim sPos As String
 
@@ -1497,7 +1497,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("Message", 9, False, "", vbNullString, True)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -1547,7 +1547,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
         Dim bFound As Boolean
         Dim clsFieldList As clsFieldList
@@ -1669,7 +1669,7 @@ ProcError:
         End If
 
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -1784,7 +1784,7 @@ ProcError:
                                 ColCollection.Add(clsCommParam)
                                 clsCommParam = New clsCommDBParam("C_ID", 4, False, clsValue.C_ID, vbNullString)
                                 ColCollection.Add(clsCommParam)
-                                clsCommDBXML = New clsRENSAFENCommXML
+                                clsCommDBXML = New clsMUGPDACommXML
                                 With clsCommDBXML
                                     .CommURL = m_sCommURL
                                     .SQLServer = m_sSQLServer
@@ -1817,7 +1817,7 @@ ProcError:
                                 ColCollection.Add(clsCommParam)
                                 clsCommParam = New clsCommDBParam("FIC_ID", 8, False, "", vbNullString)
                                 ColCollection.Add(clsCommParam)
-                                clsCommDBXML = New clsRENSAFENCommXML
+                                clsCommDBXML = New clsMUGPDACommXML
                                 With clsCommDBXML
                                     .CommURL = m_sCommURL
                                     .SQLServer = m_sSQLServer
@@ -1953,7 +1953,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
 
         Delete = 1
@@ -1981,7 +1981,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("Deleted", 5, False, CStr(1), vbNullString)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -2011,7 +2011,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
 
         DeleteByParent = 1
@@ -2039,7 +2039,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("Deleted", 5, False, CStr(1), vbNullString)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -2070,7 +2070,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
 
         UnDelete = 1
@@ -2093,7 +2093,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("Deleted", 5, False, CStr(0), vbNullString)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -2119,7 +2119,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
 
         Expunge = 1
@@ -2140,7 +2140,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("R_ID", 4, False, m_sR_ID, vbNullString)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -2169,7 +2169,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
 
         ExpungeEX = 1
@@ -2192,7 +2192,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("ExpungeCode", 5, False, ExpungeCode, vbNullString)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -2218,7 +2218,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
 
         UnVerify = 1
@@ -2239,7 +2239,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("R_ID", 4, False, m_sR_ID, vbNullString)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -2268,7 +2268,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
         Dim sNewState As String
 
@@ -2289,7 +2289,7 @@ ProcError:
         ColCollection.Add(clsCommParam)
         clsCommParam = New clsCommDBParam("R_ID", 3, False, "", vbNullString, True)
         ColCollection.Add(clsCommParam)
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
@@ -2331,7 +2331,7 @@ ProcError:
 
         Dim ColCollection As Collection
         Dim clsCommParam As clsCommDBParam
-        Dim clsCommDBXML As clsRENSAFENCommXML
+        Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
         Dim lUBColumns As Long
 
@@ -2351,7 +2351,7 @@ ProcError:
         clsCommParam = New clsCommDBParam("R_ID", 1, False, m_sR_ID, vbNullString)
         ColCollection.Add(clsCommParam)
 
-        clsCommDBXML = New clsRENSAFENCommXML
+        clsCommDBXML = New clsMUGPDACommXML
 
         With clsCommDBXML
             .CommURL = m_sCommURL
