@@ -1,2 +1,0 @@
--- Removes image @O_ID.
-DELETE FROM Objects WHERE O_ID = @O_ID;
