@@ -7,10 +7,20 @@ name=${1:-}
 shift || true
 case "$name" in
   MobileID|VBMagStripeControlSample1|Examples) ;;
-  MUGRemoteServer) ;;
+  MUGRemoteServer) exec mono MUGRemoteServer.exe "$@";;
   *) echo "usage: bash run.sh MobileID|VBMagStripeControlSample1|MUGRemoteServer|Examples [args]" >&2; exit 2;;
 esac
-if [ -z "${DISPLAY:-}" ]; then
-  exec xvfb-run -a mono "$name.exe" "$@"
+# MobileID and Examples need the remote-server stand-in: started in the background unless one
+# already listens, and stopped when the program ends.
+server_up() { (exec 3<>/dev/tcp/127.0.0.1/18080) 2>/dev/null; }
+if [ "$name" != VBMagStripeControlSample1 ] && ! server_up; then
+  mono MUGRemoteServer.exe > MUGRemoteServer.log 2>&1 &
+  server_pid=$!
+  trap 'kill $server_pid 2>/dev/null' EXIT
+  for _ in $(seq 50); do server_up && break; sleep 0.2; done
 fi
-exec mono "$name.exe" "$@"
+if [ -z "${DISPLAY:-}" ]; then
+  xvfb-run -a mono "$name.exe" "$@"
+else
+  mono "$name.exe" "$@"
+fi
