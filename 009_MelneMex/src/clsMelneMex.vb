@@ -1,11 +1,10 @@
-Imports MUGPDAIFImportUI
 ''' <summary>
 ''' Plug-in wrapper that stores the caller's connection, login and record identifiers and hands them
 ''' to a new frmFingerImport on each Display call. The only values copied back from the form are the
 ''' image, the image type and the finger name.
 ''' </summary>
 Public Class clsMelneMex
-    Inherits clsIFImportUI
+    Implements MUGPDAIFImportUI.clsIFImportUI
     Private m_sCommURL As String
     Private m_sSQLServer As String
     Private m_sDSN As String
@@ -37,14 +36,14 @@ Public Class clsMelneMex
     ''' These defaults are what the form receives if the caller never sets them. Finger starts as ""
     ''' so the form is given an empty string rather than Nothing.
     ''' </summary>
-    Private m_eImageType As RENSAFENImageType = RENSAFENImageType.Compressed
+    Private m_eImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.MUGPDAImageType_WSQ
     Private m_sFinger As String = ""
     Private m_bCompress As Boolean = True
     Private m_bLocal As Boolean = False
     Private m_bLimitFingers As Boolean = False
     Private m_sLimitedFingers() As String
     Private m_iNumLimitedFingers As Integer = 0
-    Public Overrides Property CommURL() As String
+    Public Property CommURL() As String Implements MUGPDAIFImportUI.clsIFImportUI.CommURL
         Get
             CommURL = m_sCommURL
         End Get
@@ -52,7 +51,7 @@ Public Class clsMelneMex
             m_sCommURL = Newvalue
         End Set
     End Property
-    Public Overrides Property SQLServer() As String
+    Public Property SQLServer() As String Implements MUGPDAIFImportUI.clsIFImportUI.SQLServer
         Get
             SQLServer = m_sSQLServer
         End Get
@@ -60,7 +59,7 @@ Public Class clsMelneMex
             m_sSQLServer = Newvalue
         End Set
     End Property
-    Public Overrides Property DSN() As String
+    Public Property DSN() As String Implements MUGPDAIFImportUI.clsIFImportUI.DSN
         Get
             DSN = m_sDSN
         End Get
@@ -68,7 +67,7 @@ Public Class clsMelneMex
             m_sDSN = Newvalue
         End Set
     End Property
-    Public Overrides Property DBUserName() As String
+    Public Property DBUserName() As String Implements MUGPDAIFImportUI.clsIFImportUI.DBUserName
         Get
             DBUserName = m_sDBUserName
         End Get
@@ -76,7 +75,7 @@ Public Class clsMelneMex
             m_sDBUserName = Newvalue
         End Set
     End Property
-    Public Overrides Property DBPassword() As String
+    Public Property DBPassword() As String Implements MUGPDAIFImportUI.clsIFImportUI.DBPassword
         Get
             DBPassword = m_sDBPassword
         End Get
@@ -84,7 +83,7 @@ Public Class clsMelneMex
             m_sDBPassword = Newvalue
         End Set
     End Property
-    Public Overrides Property Site() As String
+    Public Property Site() As String Implements MUGPDAIFImportUI.clsIFImportUI.Site
         Get
             Site = m_sSite
         End Get
@@ -92,7 +91,7 @@ Public Class clsMelneMex
             m_sSite = Newvalue
         End Set
     End Property
-    Public Overrides Property SI_ID() As String
+    Public Property SI_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.SI_ID
         Get
             SI_ID = m_sSI_ID
         End Get
@@ -100,7 +99,7 @@ Public Class clsMelneMex
             m_sSI_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property UserName() As String
+    Public Property UserName() As String Implements MUGPDAIFImportUI.clsIFImportUI.UserName
         Get
             UserName = m_sUserName
         End Get
@@ -108,7 +107,7 @@ Public Class clsMelneMex
             m_sUserName = Newvalue
         End Set
     End Property
-    Public Overrides Property Password() As String
+    Public Property Password() As String Implements MUGPDAIFImportUI.clsIFImportUI.Password
         Get
             Password = m_sPassword
         End Get
@@ -116,7 +115,7 @@ Public Class clsMelneMex
             m_sPassword = Newvalue
         End Set
     End Property
-    Public Overrides Property Top_D_ID() As String
+    Public Property Top_D_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.Top_D_ID
         Get
             Top_D_ID = m_sTop_D_ID
         End Get
@@ -124,7 +123,7 @@ Public Class clsMelneMex
             m_sTop_D_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property Parent_D_ID() As String
+    Public Property Parent_D_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.Parent_D_ID
         Get
             Parent_D_ID = m_sParent_D_ID
         End Get
@@ -132,7 +131,7 @@ Public Class clsMelneMex
             m_sParent_D_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property D_ID() As String
+    Public Property D_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.D_ID
         Get
             D_ID = m_sD_ID
         End Get
@@ -140,7 +139,7 @@ Public Class clsMelneMex
             m_sD_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property Top_R_ID() As String
+    Public Property Top_R_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.Top_R_ID
         Get
             Top_R_ID = m_sTop_R_ID
         End Get
@@ -148,7 +147,7 @@ Public Class clsMelneMex
             m_sTop_R_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property Parent_R_ID() As String
+    Public Property Parent_R_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.Parent_R_ID
         Get
             Parent_R_ID = m_sParent_R_ID
         End Get
@@ -156,7 +155,7 @@ Public Class clsMelneMex
             m_sParent_R_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property R_ID() As String
+    Public Property R_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.R_ID
         Get
             R_ID = m_sR_ID
         End Get
@@ -164,7 +163,7 @@ Public Class clsMelneMex
             m_sR_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property F_ID() As String
+    Public Property F_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.F_ID
         Get
             F_ID = m_sF_ID
         End Get
@@ -172,7 +171,7 @@ Public Class clsMelneMex
             m_sF_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property FI_ID() As String
+    Public Property FI_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.FI_ID
         Get
             FI_ID = m_sFI_ID
         End Get
@@ -180,7 +179,7 @@ Public Class clsMelneMex
             m_sFI_ID = Newvalue
         End Set
     End Property
-    Public Overrides Property ReturnImageByteArrayToCaller() As Boolean
+    Public Property ReturnImageByteArrayToCaller() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.ReturnImageByteArrayToCaller
         Get
             ReturnImageByteArrayToCaller = m_bReturnImageByteArrayToCaller
         End Get
@@ -188,7 +187,7 @@ Public Class clsMelneMex
             m_bReturnImageByteArrayToCaller = Newvalue
         End Set
     End Property
-    Public Overrides Property ImageByteArray() As Byte()
+    Public Property ImageByteArray() As Byte() Implements MUGPDAIFImportUI.clsIFImportUI.ImageByteArray
         Get
             ImageByteArray = m_oImageByteArray
         End Get
@@ -196,15 +195,15 @@ Public Class clsMelneMex
             m_oImageByteArray = Newvalue
         End Set
     End Property
-    Public Overrides Property ImageType() As RENSAFENImageType
+    Public Property ImageType() As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType Implements MUGPDAIFImportUI.clsIFImportUI.ImageType
         Get
             ImageType = m_eImageType
         End Get
-        Set(ByVal Newvalue As RENSAFENImageType)
+        Set(ByVal Newvalue As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType)
             m_eImageType = Newvalue
         End Set
     End Property
-    Public Overrides Property Compress() As Boolean
+    Public Property Compress() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.Compress
         Get
             Compress = m_bCompress
         End Get
@@ -212,7 +211,7 @@ Public Class clsMelneMex
             m_bCompress = Newvalue
         End Set
     End Property
-    Public Overrides Property Local() As Boolean
+    Public Property Local() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.Local
         Get
             Local = m_bLocal
         End Get
@@ -224,7 +223,7 @@ Public Class clsMelneMex
     ''' Reads always return False and the setter discards the value, so setting this property has no
     ''' effect on this plug-in.
     ''' </summary>
-    Public Overrides Property KeepAlive() As Boolean
+    Public Property KeepAlive() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.KeepAlive
         Get
             KeepAlive = False
         End Get
@@ -232,7 +231,7 @@ Public Class clsMelneMex
 
         End Set
     End Property
-    Public Overrides Property Finger() As String
+    Public Property Finger() As String Implements MUGPDAIFImportUI.clsIFImportUI.Finger
         Get
             Finger = m_sFinger
         End Get
@@ -240,7 +239,7 @@ Public Class clsMelneMex
             m_sFinger = Newvalue
         End Set
     End Property
-    Public Overrides Property LimitFingers() As Boolean
+    Public Property LimitFingers() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.LimitFingers
         Get
             LimitFingers = m_bLimitFingers
         End Get
@@ -248,7 +247,7 @@ Public Class clsMelneMex
             m_bLimitFingers = Newvalue
         End Set
     End Property
-    Public Overrides Property LimitedFingers() As String()
+    Public Property LimitedFingers() As String() Implements MUGPDAIFImportUI.clsIFImportUI.LimitedFingers
         Get
             LimitedFingers = m_sLimitedFingers
         End Get
@@ -256,7 +255,7 @@ Public Class clsMelneMex
             m_sLimitedFingers = Newvalue
         End Set
     End Property
-    Public Overrides Property NumLimitedFingers() As Integer
+    Public Property NumLimitedFingers() As Integer Implements MUGPDAIFImportUI.clsIFImportUI.NumLimitedFingers
         Get
             NumLimitedFingers = m_iNumLimitedFingers
         End Get
@@ -268,7 +267,7 @@ Public Class clsMelneMex
     ''' Returns the dialog's own result. A new form is created on every call, so nothing carries
     ''' over between calls except the fields of this class.
     ''' </summary>
-    Public Overrides Function Display() As Boolean
+    Public Function Display() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.Display
         Dim oForm As frmFingerImport
         Dim bRetVal As Boolean
         Dim bSuccess As Boolean
@@ -317,7 +316,7 @@ Public Class clsMelneMex
     ''' <summary>
     ''' Always returns 0.
     ''' </summary>
-    Public Overrides Function DeInit() As Integer
+    Public Function DeInit() As Integer Implements MUGPDAIFImportUI.clsIFImportUI.DeInit
         DeInit = 0
     End Function
 End Class

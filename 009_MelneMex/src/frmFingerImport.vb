@@ -885,7 +885,7 @@ WriteCameraImageToFile_Error:
         End If
 
         m_oJalmeLio.DisplayStatus(Me.Text, "Processing Image")
-        iReturn = oImageConvert.ConvertImage(m_sFileName & ".bmp", MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.BMP, m_eImageType, 0, 0, 0, 0, 0)
+        iReturn = oImageConvert.ConvertImage(m_sFileName & ".bmp", MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP, m_eImageType, 0, 0, 0, 0, 0)
         If iReturn <> 0 Then
             m_oJalmeLio.HideStatus()
             m_sLastError = oImageConvert.LastError() 

@@ -1048,8 +1048,8 @@ ErrorHandler:
 
         m_oJalmeLio.DisplayStatus(Me.Text, "Processing Image")
 
-        ' The source is always read as duo_bmp, the bitmap saved from the preview.
-        iRetVal = oMUGPDAImageConvert.ConvertImage(m_sFileName & ".bmp", clsIFImportUI.MUGPDAImageType.duo_bmp, m_eImageType, 0, 0, 0, 0, 0)
+        ' The source is always read as a bitmap, the one saved from the preview.
+        iRetVal = oMUGPDAImageConvert.ConvertImage(m_sFileName & ".bmp", clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP, m_eImageType, 0, 0, 0, 0, 0)
         If iRetVal <> 0 Then
             m_oJalmeLio.HideStatus()
             m_sLastError = oMUGPDAImageConvert.LastError()
