@@ -1,0 +1,2 @@
+-- Removes image @O_ID.
+DELETE FROM Objects WHERE O_ID = @O_ID;

@@ -1,0 +1,2 @@
+-- Person record @R_ID unless deleted, one column per field Tag.
+SELECT R_ID, Name, Sex, Marks, Photo, Scar, Tattoo FROM PersonView WHERE R_ID = @R_ID AND Deleted = 0;
