@@ -8,6 +8,7 @@ Module Program
         If args.Length > 0 Then sCommand = args(0)
         Select Case sCommand
             Case "status" : Return Foundation.Status()
+            Case "match" : Return Matchers.Match(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
             Case "record" : Return Records.Record(If(args.Length > 1, args(1), Nothing))
             Case "match" : Return Matchers.Match(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
             Case Else

@@ -3,7 +3,6 @@ Option Explicit On
 Imports System.IO
 Imports System.Runtime.InteropServices
 Imports System.Text
-Imports MUGPDAIFFPMatcher.clsIFFPMatcher
 Imports System.Reflection
 
 ''' <summary>
@@ -12,7 +11,7 @@ Imports System.Reflection
 ''' LastError holds the reason.
 ''' </summary>
 Public Class clsMUGPDAFPMatcherCrossmatch
-    Inherits MUGPDAIFFPMatcher.clsIFFPMatcher
+    Implements MUGPDAIFFPMatcher.clsIFFPMatcher
 
     Private m_sPath As String
 
@@ -56,7 +55,7 @@ Public Class clsMUGPDAFPMatcherCrossmatch
 
 #End Region
 
-    Public Function LastError() As String
+    Public Function LastError() As String Implements MUGPDAIFFPMatcher.clsIFFPMatcher.LastError
 
         LastError = m_sLastError
 
@@ -92,14 +91,14 @@ Public Class clsMUGPDAFPMatcherCrossmatch
 
     End Sub
 
-    Public Function InitMatcher() As Integer
+    Public Function InitMatcher() As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.InitMatcher
 
         ' Always 0. No native set-up is done here.
         InitMatcher = 0
 
     End Function
 
-    Public Function EnrollFingerFromFile(ByVal sFileName As String) As Integer
+    Public Function EnrollFingerFromFile(ByVal sFileName As String) As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.EnrollFingerFromFile
 
         ' Enrolls (creates a template for ) a finger from a file.  "Enrolled" template is
         '   accessible through m_sFPTemplate
@@ -129,7 +128,7 @@ Error_Handler:
 
     End Function
 
-    Public Function LoadTemplateFromFile(ByVal sFileName As String) As Integer
+    Public Function LoadTemplateFromFile(ByVal sFileName As String) As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.LoadTemplateFromFile
 
         ' Loads "enrolled" template from a file.  Template becomes accessible through m_sFPTemplate
         On Error GoTo Error_Handler
@@ -163,7 +162,7 @@ Error_Handler:
 
     End Function
 
-    Public Function WriteTemplateToFile(ByVal sFileName As String) As Integer
+    Public Function WriteTemplateToFile(ByVal sFileName As String) As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.WriteTemplateToFile
 
         ' Writes the current "enrolled" template to file
 
@@ -198,7 +197,7 @@ Error_Handler:
 
     End Function
 
-    Public Function VerifyFingerFromFile(ByVal sFileName As String, ByRef bMatch As Boolean) As Integer
+    Public Function VerifyFingerFromFile(ByVal sFileName As String, ByRef bMatch As Boolean) As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.VerifyFingerFromFile
 
         ' Creates a template from a file and then compares it to the current "enrolled" template.
         '   bMatch tells whether templates match
@@ -256,7 +255,7 @@ Error_Handler:
 
     End Function
 
-    Public Function VerifyTemplatesFromFiles(ByVal sFileName1 As String, ByVal sFileName2 As String, ByRef bMatch As Boolean) As Integer
+    Public Function VerifyTemplatesFromFiles(ByVal sFileName1 As String, ByVal sFileName2 As String, ByRef bMatch As Boolean) As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.VerifyTemplatesFromFiles
 
         ' Loads two previously created templates from file and verifies them.
 

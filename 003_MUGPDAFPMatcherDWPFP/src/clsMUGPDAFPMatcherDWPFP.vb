@@ -14,7 +14,7 @@ Public Class clsMUGPDAFPMatcherDWPFP
 
 #Region " FPMatcherDWPFP.DLL imports"
     Declare Function fnGetMaxTemplateSize Lib "FPMatcherDWPFP.dll" Alias "fnGetMaxTemplateSize" (ByRef iMaxSize As Integer) As Integer
-    Declare Function DWPFP_ExtractTemplateFromBMP Lib "FPMatcherDWPFP.dll" Alias "DWPFP_ExtractTemplateFromBMP" (ByVal sbBmp As System.Text.StringBuilder, ByRef lBmpLength As Long, ByVal sbFPTemplate As System.Text.StringBuilder, ByRef lTemplateLength As Long, ByVal sbErrorMsg As System.Text.StringBuilder, ByRef lMaxMsg As Long) As Integer
+    Declare Function DWPFP_ExtractTemplateFromBMP Lib "FPMatcherDWPFP.dll" Alias "DWPFP_ExtractTemplateFromBMP" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.CustomMarshaler, MarshalTypeRef:=GetType(clsAnsiTextMarshaler))> ByVal sbBmp As System.Text.StringBuilder, ByRef lBmpLength As Long, ByVal sbFPTemplate As System.Text.StringBuilder, ByRef lTemplateLength As Long, ByVal sbErrorMsg As System.Text.StringBuilder, ByRef lMaxMsg As Long) As Integer
     Declare Function DWPFP_ResetMatcher Lib "FPMatcherDWPFP.dll" Alias "DWPFP_ResetMatcher" (ByVal sbFPTemplate As System.Text.StringBuilder, ByVal sbErrorMsg As System.Text.StringBuilder, ByRef lMaxMsg As Long) As Integer
     Declare Function DWPFP_MatchNextTemplate Lib "FPMatcherDWPFP.dll" Alias "DWPFP_MatchNextTemplate" (ByVal sbFPTemplate As System.Text.StringBuilder, ByVal sbErrorMsg As System.Text.StringBuilder, ByRef lMaxMsg As Long) As Integer
 #End Region
@@ -364,5 +364,39 @@ ErrHand:
             bReturn = False
         End If
         Return bReturn
+    End Function
+End Class
+
+''' <summary>
+''' Passes the BMP text as ANSI char* with its embedded NUL characters, as desktop .NET does;
+''' Mono's own ANSI marshalling stops at the first NUL.
+''' </summary>
+Friend Class clsAnsiTextMarshaler
+    Implements System.Runtime.InteropServices.ICustomMarshaler
+
+    Public Shared Function GetInstance(ByVal sCookie As String) As System.Runtime.InteropServices.ICustomMarshaler
+        Return New clsAnsiTextMarshaler
+    End Function
+
+    Public Function MarshalManagedToNative(ByVal oManaged As Object) As IntPtr Implements System.Runtime.InteropServices.ICustomMarshaler.MarshalManagedToNative
+        Dim abText() As Byte = System.Text.Encoding.Default.GetBytes(oManaged.ToString() & ChrW(0))
+        Dim pNative As IntPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(abText.Length)
+        System.Runtime.InteropServices.Marshal.Copy(abText, 0, pNative, abText.Length)
+        Return pNative
+    End Function
+
+    Public Sub CleanUpNativeData(ByVal pNative As IntPtr) Implements System.Runtime.InteropServices.ICustomMarshaler.CleanUpNativeData
+        System.Runtime.InteropServices.Marshal.FreeHGlobal(pNative)
+    End Sub
+
+    Public Function MarshalNativeToManaged(ByVal pNative As IntPtr) As Object Implements System.Runtime.InteropServices.ICustomMarshaler.MarshalNativeToManaged
+        Return Nothing
+    End Function
+
+    Public Sub CleanUpManagedData(ByVal oManaged As Object) Implements System.Runtime.InteropServices.ICustomMarshaler.CleanUpManagedData
+    End Sub
+
+    Public Function GetNativeDataSize() As Integer Implements System.Runtime.InteropServices.ICustomMarshaler.GetNativeDataSize
+        Return -1
     End Function
 End Class

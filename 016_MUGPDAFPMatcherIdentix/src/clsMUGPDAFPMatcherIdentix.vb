@@ -1,7 +1,7 @@
 Imports DSVII_IdentixFPConverterWrapper
 
 Public Class clsMUGPDAFPMatcherIdentix
-    Inherits MUGPDAIFFPMatcher.clsIFFPMatcher
+    Implements MUGPDAIFFPMatcher.clsIFFPMatcher
 
     Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & System.IO.Path.DirectorySeparatorChar
     Private m_sLastError As String
@@ -11,7 +11,7 @@ Public Class clsMUGPDAFPMatcherIdentix
     Private m_iMatchThreshold As Int32 = 200
     Private m_bDisplayScore As Boolean = False
 
-    Public Function LastError() As String
+    Public Function LastError() As String Implements MUGPDAIFFPMatcher.clsIFFPMatcher.LastError
         Return m_sLastError
     End Function
 
@@ -34,11 +34,11 @@ Public Class clsMUGPDAFPMatcherIdentix
         End If
     End Sub
 
-    Public Function InitMatcher() As Int32
+    Public Function InitMatcher() As Int32 Implements MUGPDAIFFPMatcher.clsIFFPMatcher.InitMatcher
         Return 0
     End Function
 
-    Public Function EnrollFingerFromFile(ByVal sFileName As String) As Int32
+    Public Function EnrollFingerFromFile(ByVal sFileName As String) As Int32 Implements MUGPDAIFFPMatcher.clsIFFPMatcher.EnrollFingerFromFile
         Dim iError As Int32
 
         ' Every Exit Function and the error handler fall through with this 1. Only reaching Return
@@ -71,7 +71,7 @@ HandleErr:
 
     End Function
 
-    Public Function LoadTemplateFromFile(ByVal sFileName As String) As Integer
+    Public Function LoadTemplateFromFile(ByVal sFileName As String) As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.LoadTemplateFromFile
         Dim oFS As System.IO.FileStream
 
         LoadTemplateFromFile = 1
@@ -105,7 +105,7 @@ HandleErr:
 
     End Function
 
-    Public Function WriteTemplateToFile(ByVal sFileName As String) As Integer
+    Public Function WriteTemplateToFile(ByVal sFileName As String) As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.WriteTemplateToFile
         Dim oFS As System.IO.FileStream
 
         WriteTemplateToFile = 1
@@ -135,7 +135,7 @@ HandleErr:
 
     End Function
 
-    Public Function VerifyFingerFromFile(ByVal sFileName As String, ByRef bMatch As Boolean) As Int32
+    Public Function VerifyFingerFromFile(ByVal sFileName As String, ByRef bMatch As Boolean) As Int32 Implements MUGPDAIFFPMatcher.clsIFFPMatcher.VerifyFingerFromFile
         Dim iMatchScore As Int32
         Dim iError As Int32
         Dim oImageTemplate As Object = Nothing
@@ -168,7 +168,7 @@ HandleErr:
 
     End Function
 
-    Public Function VerifyTemplatesFromFiles(ByVal sFileName1 As String, ByVal sFileName2 As String, ByRef bMatch As Boolean) As Integer
+    Public Function VerifyTemplatesFromFiles(ByVal sFileName1 As String, ByVal sFileName2 As String, ByRef bMatch As Boolean) As Integer Implements MUGPDAIFFPMatcher.clsIFFPMatcher.VerifyTemplatesFromFiles
         Dim iError As Integer
         Dim iMatchScore As Int32
         Dim oTempTemplate() As Byte

@@ -4,7 +4,7 @@ Imports MUGPDAIFFPMatcher
 Imports DSVII_DD
 
 Public Class clsMUGPDAFPMatcher
-    Inherits clsIFFPMatcher
+    Implements clsIFFPMatcher
 
     ''' <summary>
     ''' The configuration file is looked up beside this assembly. The trailing backslash lets a file
@@ -17,7 +17,7 @@ Public Class clsMUGPDAFPMatcher
     ''' <summary>
     ''' Never cleared on success, so it can still hold an earlier failure's text.
     ''' </summary>
-    Public Function LastError() As String
+    Public Function LastError() As String Implements clsIFFPMatcher.LastError
         LastError = m_sLastError
     End Function
 
@@ -67,7 +67,7 @@ ErrorHandler:
                 MsgBoxStyle.OkOnly, "ImportUI")
     End Sub
 
-    Public Overloads Function InitMatcher() As Integer
+    Public Overloads Function InitMatcher() As Integer Implements clsIFFPMatcher.InitMatcher
         On Error GoTo ErrorHandler
 
         ' Returns 0 on success and 1 on any failure.
@@ -97,7 +97,7 @@ ErrorHandler:
         m_sLastError = "Error (clsMUGPDAFPMatcher.InitMatcher): " & CStr(Err.Number) & " - " & Err.Description
     End Function
 
-    Public Overloads Function EnrollFingerFromFile(ByVal sFileName As String) As Integer
+    Public Overloads Function EnrollFingerFromFile(ByVal sFileName As String) As Integer Implements clsIFFPMatcher.EnrollFingerFromFile
         EnrollFingerFromFile = 1
         Dim iResult As Integer
 
@@ -116,7 +116,7 @@ ErrorHandler:
         End If
     End Function
 
-    Public Overloads Function LoadTemplateFromFile(ByVal sFileName As String) As Integer
+    Public Overloads Function LoadTemplateFromFile(ByVal sFileName As String) As Integer Implements clsIFFPMatcher.LoadTemplateFromFile
         LoadTemplateFromFile = 1
         Dim iResult As Integer
 
@@ -132,7 +132,7 @@ ErrorHandler:
         End If
     End Function
 
-    Public Overloads Function WriteTemplateToFile(ByVal sFileName As String) As Integer
+    Public Overloads Function WriteTemplateToFile(ByVal sFileName As String) As Integer Implements clsIFFPMatcher.WriteTemplateToFile
         WriteTemplateToFile = 1
         Dim iResult As Integer
 
@@ -148,7 +148,7 @@ ErrorHandler:
         End If
     End Function
 
-    Public Overloads Function VerifyFingerFromFile(ByVal sFileName As String, ByRef bMatch As Boolean) As Integer
+    Public Overloads Function VerifyFingerFromFile(ByVal sFileName As String, ByRef bMatch As Boolean) As Integer Implements clsIFFPMatcher.VerifyFingerFromFile
         VerifyFingerFromFile = 1
         Dim iResult As Integer
 
@@ -166,7 +166,7 @@ ErrorHandler:
 
     Public Overloads Function VerifyTemplatesFromFiles(ByVal sFileName1 As String, _
                                                        ByVal sFileName2 As String, _
-                                                       ByRef bMatch As Boolean) As Integer
+                                                       ByRef bMatch As Boolean) As Integer Implements clsIFFPMatcher.VerifyTemplatesFromFiles
         VerifyTemplatesFromFiles = 1
         Dim iResult As Integer
 
