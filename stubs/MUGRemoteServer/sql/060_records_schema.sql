@@ -92,7 +92,7 @@ BEGIN
     DELETE FROM Person WHERE R_ID = old.R_ID;
     DELETE FROM FieldInstanceCodes WHERE FI_ID IN (SELECT FI_ID FROM FieldInstances WHERE R_ID = old.R_ID);
     DELETE FROM FieldInstances WHERE R_ID = old.R_ID;
-    DELETE FROM Objects WHERE D_ID = old.D_ID AND R_ID = old.R_ID;
+    DELETE FROM Objects WHERE D_ID = CAST(old.D_ID AS TEXT) AND R_ID = CAST(old.R_ID AS TEXT);
 END;
 
 -- Security actions (ObjectCreate, ObjectDelete, ObjectDeleteCapture) a group may take on a
