@@ -40,6 +40,7 @@ Module Server
         Database.Open(Path.Combine(Folder, "sql"))
         DBService.Register()
         ImageService.Register()
+        FIOMUService.Register()
 
         Dim oListener As New HttpListener
         oListener.Prefixes.Add(sUrl.Substring(0, sUrl.LastIndexOf("/"c) + 1))
