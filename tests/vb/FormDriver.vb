@@ -6,6 +6,9 @@
 Public Class FormDriver
     Private Shared ReadOnly m_oSteps As New Queue(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
     Private Shared m_oTimer As Timer
+    Private Shared m_oTimerThread As Threading.Thread
+    Private Shared ReadOnly m_oSeen As New Dictionary(Of Form, DateTime)
+    Private Shared m_dWaitingSince As DateTime
 
     ''' <summary>Queues a step for the first open form whose caption starts with sTitle.</summary>
     Public Shared Sub WhenShown(ByVal sTitle As String, ByVal oAct As Action(Of Form))
@@ -14,10 +17,13 @@ Public Class FormDriver
 
     Public Shared Sub WhenShown(ByVal oAccept As Func(Of Form, Boolean), ByVal oAct As Action(Of Form))
         m_oSteps.Enqueue(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(oAccept, oAct))
-        If m_oTimer Is Nothing Then
+        ' A Forms timer ticks only in the message loop of the thread that made it.
+        If m_oTimer Is Nothing OrElse m_oTimerThread IsNot Threading.Thread.CurrentThread Then
             m_oTimer = New Timer With {.Interval = 100}
+            m_oTimerThread = Threading.Thread.CurrentThread
             AddHandler m_oTimer.Tick, AddressOf Tick
         End If
+        If Not m_oTimer.Enabled Then m_dWaitingSince = DateTime.Now
         m_oTimer.Enabled = True
     End Sub
 
@@ -35,8 +41,23 @@ Public Class FormDriver
     ''' <summary>Drops the steps left by a test that failed.</summary>
     Public Shared Sub Reset()
         m_oSteps.Clear()
+        m_oSeen.Clear()
         If m_oTimer IsNot Nothing Then m_oTimer.Enabled = False
     End Sub
+
+    ''' <summary>Raises a control's KeyDown for a key, as pressing it with the control focused.</summary>
+    Public Shared Sub PressKey(ByVal oControl As Control, ByVal eKey As Keys)
+        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oControl, New Object() {New KeyEventArgs(eKey)})
+    End Sub
+
+    ''' <summary>Raises a control's Click, for controls without PerformClick.</summary>
+    Public Shared Sub Click(ByVal oControl As Control)
+        GetType(Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oControl, New Object() {EventArgs.Empty})
+    End Sub
+
+    Public Shared Function Find(Of T As Control)(ByVal f As Form, ByVal sName As String) As T
+        Return CType(f.Controls.Find(sName, True)(0), T)
+    End Function
 
     Public Shared Function MessageText(ByVal f As Form) As String
         Return CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
@@ -48,13 +69,30 @@ Public Class FormDriver
             Return
         End If
         Dim oStep = m_oSteps.Peek()
-        For Each f As Form In Application.OpenForms
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+            ' A form is acted on once it has been open for 700 ms, so that its own start-up
+            ' timers have run.
             If oStep.Key.Invoke(f) Then
-                m_oSteps.Dequeue()
-                oStep.Value.Invoke(f)
-                Return
+                If Not m_oSeen.ContainsKey(f) Then m_oSeen(f) = DateTime.Now
+                If (DateTime.Now - m_oSeen(f)).TotalMilliseconds >= 700 Then
+                    m_oSteps.Dequeue()
+                    m_oSeen.Clear()
+                    m_dWaitingSince = DateTime.Now
+                    ' Posted, so that a dialog the action opens runs its loop outside this tick.
+                    f.BeginInvoke(oStep.Value, f)
+                    Return
+                End If
             End If
         Next
+        ' A step that finds no form within 60 s fails the test instead of hanging it: the steps
+        ' are dropped and every open dialog is closed.
+        If (DateTime.Now - m_dWaitingSince).TotalSeconds > 60 Then
+            Console.WriteLine("FormDriver: no form for a step; open: " & String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.Text)))
+            Reset()
+            For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
+                If f.Modal Then f.Close()
+            Next
+        End If
     End Sub
 
 End Class
