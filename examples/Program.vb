@@ -8,6 +8,9 @@ Module Program
         If args.Length > 0 Then sCommand = args(0)
         Select Case sCommand
             Case "status" : Return Foundation.Status()
+            Case "import-image" : Return Images.ImportImage(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
+            Case "convert" : Return Images.Convert(If(args.Length > 1, args(1), Nothing))
+            Case "compress" : Return Images.Compress(If(args.Length > 1, args(1), Nothing))
             Case "match" : Return Matchers.Match(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
             Case "record" : Return Records.Record(If(args.Length > 1, args(1), Nothing))
             Case "match" : Return Matchers.Match(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))

@@ -1,10 +1,10 @@
 Option Explicit On 
 
 Imports OpenNETCF.Drawing
-Imports RENSAFENImageConvert
+Imports MUGPDAImageConvert
 
 Imports LordaRel
-Imports RENSAFENDisplayForm
+Imports MUGPDADisplayForm
 Imports JalmeLio
 
 Imports MUGPDAIFImportUI
@@ -42,11 +42,11 @@ Public Class clsDorleTec
 
     ''' <summary>
     ''' These defaults reach the form on every Display unless the caller changes them: no image
-    ''' returned, TIFF_Fax_G4 format, compression on.
+    ''' returned, JPEG format, compression on.
     ''' </summary>
     Private m_bReturnImageByteArrayToCaller As Boolean = False
     Private m_oImageByteArray As Byte()
-    Private m_eImageType As clsIFImportUI.RENSAFENImageType = clsIFImportUI.RENSAFENImageType.TIFF_Fax_G4
+    Private m_eImageType As clsIFImportUI.MUGPDAImageType = clsIFImportUI.MUGPDAImageType.MUGPDAImageType_JPEG
     Private m_bCompress As Boolean = True
 
     Private m_bLocal As Boolean = False
@@ -240,11 +240,11 @@ Public Class clsDorleTec
     ''' This is both input and output. After a successful Display that returns the image, it holds
     ''' the format the form reports, not the value the caller set.
     ''' </summary>
-    Public Property ImageType() As clsIFImportUI.RENSAFENImageType Implements clsIFImportUI.ImageType
+    Public Property ImageType() As clsIFImportUI.MUGPDAImageType Implements clsIFImportUI.ImageType
         Get
             ImageType = m_eImageType
         End Get
-        Set(ByVal Value As clsIFImportUI.RENSAFENImageType)
+        Set(ByVal Value As clsIFImportUI.MUGPDAImageType)
             m_eImageType = Value
         End Set
     End Property

@@ -3,7 +3,6 @@ Imports OpenNETCF.Drawing.Imaging
 Imports OpenNETCF.Drawing
 Imports System.Drawing.Imaging
 Imports MUGPDAIFImportUI
-Imports MUGPDAIFImportUI.clsIFImportUI
 
 ''' <summary>
 ''' Modal capture form. Each worker function returns 0 on success and 1 (SUB_NAME) on failure, with
@@ -849,7 +848,7 @@ ErrorHandler:
         ' the two image types.
         iRet = oMUGPDAImageConvert.ConvertImage( _
             m_sFileName, _
-            MUGPDAImageType.BMP, _
+            clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP, _
             m_eImageType, _
             0, 0, 0, 0, 0)
         If iRet <> 0 Then

@@ -19,8 +19,11 @@ Module ImageService
         Server.Register("Image", "RetrieveFullBlob", AddressOf RetrieveFullBlob)
     End Sub
 
+    ''' <summary>A compressed image is restored (Huffman-decoded) and stored as the image itself.</summary>
     Private Function SaveImage(ByRef oArgs() As Object, ByRef sLastError As String) As Integer
-        Return Store(oArgs, Nothing, CStr(oArgs(11)), CBool(oArgs(12)), CType(oArgs(13), Byte()))
+        Dim bBlob() As Byte = CType(oArgs(13), Byte())
+        If CBool(oArgs(12)) Then bBlob = Uncompress(bBlob)
+        Return Store(oArgs, Nothing, CStr(oArgs(11)), False, bBlob)
     End Function
 
     Private Function EnrollFingerprint(ByRef oArgs() As Object, ByRef sLastError As String) As Integer
@@ -64,10 +67,24 @@ Module ImageService
         Return 0
     End Function
 
-    ''' <summary>The stored image as a bitmap; compressed images are not decoded yet.</summary>
+    ''' <summary>The stored image as a bitmap.</summary>
     Public Function DecodeImage(ByVal bBlob() As Byte, ByVal sImageType As String, ByVal bCompressed As Boolean) As Bitmap
-        If bCompressed Then Throw New NotSupportedException("Compressed " & sImageType & " images cannot be decoded")
+        If bCompressed Then bBlob = Uncompress(bBlob)
         Return New Bitmap(New MemoryStream(bBlob))
+    End Function
+
+    ''' <summary>The bytes of an image compressed with MUGPDAHuffman's EncodeFile.</summary>
+    Private Function Uncompress(ByVal bBlob() As Byte) As Byte()
+        Dim sFile As String = Path.GetTempFileName()
+        Dim oHuffman As New MUGPDAHuffman.clsMUGPDAHuffman
+        Try
+            File.WriteAllBytes(sFile, bBlob)
+            If oHuffman.DecodeFile(sFile, sFile & ".out") <> 0 Then Throw New InvalidDataException(oHuffman.LastError())
+            Return File.ReadAllBytes(sFile & ".out")
+        Finally
+            File.Delete(sFile)
+            File.Delete(sFile & ".out")
+        End Try
     End Function
 
     Private Function Find(ByVal sO_ID As String, ByRef sLastError As String) As SqlResult
