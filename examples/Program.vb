@@ -8,6 +8,8 @@ Module Program
         If args.Length > 0 Then sCommand = args(0)
         Select Case sCommand
             Case "status" : Return Foundation.Status()
+            Case "fio" : Return WebFIOMU.Fio(If(args.Length > 1, args(1), Nothing))
+            Case "mu" : Return WebFIOMU.Mu(If(args.Length > 1, args(1), Nothing))
             Case "import-image" : Return Images.ImportImage(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
             Case "convert" : Return Images.Convert(If(args.Length > 1, args(1), Nothing))
             Case "compress" : Return Images.Compress(If(args.Length > 1, args(1), Nothing))
