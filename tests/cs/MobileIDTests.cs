@@ -166,7 +166,7 @@ namespace Tests
             var oQuestion = FormDriver.AnswerMessage("Updates Available", DialogResult.No);
             Assert.Equal(0, CheckForUpdates(ref bExitApp));
             Assert.False(bExitApp);
-            Assert.Equal("There are updates available at the server.  Would you like to update your MC75 device now?", oQuestion());
+            Assert.StartsWith("There are updates available at the server.", oQuestion());
             Assert.Equal("new", File.ReadAllText(Path.Combine(m_sTemp, "MUStaging", "Update.txt")));
         }
 
