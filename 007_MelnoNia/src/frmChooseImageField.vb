@@ -103,7 +103,7 @@ Error_Renamed:
         Dim lHeight As Long, lWidth As Long
         Dim lTop As Long, lLeft As Long
 
-        Dim oTempDispForm As New RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        Dim oTempDispForm As New MUGPDADisplayForm.clsMUGPDADisplayForm
         oTempDispForm.GetWorkingDimensions(Me, lTop, lLeft, lWidth, lHeight, InputPanel1)
 
 

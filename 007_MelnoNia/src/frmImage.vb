@@ -1,8 +1,8 @@
 Imports LordaRel
-Imports RENSAFENCommXML
+Imports MUGPDACommXML
 Imports DranoBex
-Imports RENSAFENImportUI
-Imports RENSAFENDisplayForm
+Imports MUGPDAImportUI
+Imports MUGPDADisplayForm
 Imports JalmeLio
 Imports MUGPDAIFImportUI
 
@@ -176,7 +176,7 @@ Public Class frmImage
         End Set
     End Property
 
-    Private m_oRENSAFENCommXML As New clsRENSAFENCommXML
+    Private m_oRENSAFENCommXML As New clsMUGPDACommXML
 
     '**************************************************************************************
     ' TopLevelInsert
@@ -400,7 +400,7 @@ ErrorHandler:
         Dim lWidth As Long
         Dim lHeight As Long
 
-        Dim oRENSAFENDisplayForm As New clsRENSAFENDisplayForm
+        Dim oRENSAFENDisplayForm As New clsMUGPDADisplayForm
         oRENSAFENDisplayForm.GetWorkingDimensions(Me, lTop, lLeft, lHeight, lWidth, InputPanel1)
 
         ' Controls are stacked upward from the bottom of the working area. The button row sits 5
@@ -1206,8 +1206,8 @@ ErrorHandler:
             .F_ID = sF_ID
             .FI_ID = sFI_ID
             .Compress = True
-            .ImageType = clsIFImportUI.RENSAFENImageType.ptiIFImage
-            .DisplayType = clsImportUI.RENSAFENImportType.ptiDataCapture
+            .ImageType = clsIFImportUI.MUGPDAImageType.MUGPDAImageType_JPEG
+            .DisplayType = clsImportUI.MUGPDAImportType.MUGPDAImportType_Image
 
 
             bContinue = .Display()
