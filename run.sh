@@ -16,7 +16,7 @@ server_up() { (exec 3<>/dev/tcp/127.0.0.1/18080) 2>/dev/null; }
 if [ "$name" != VBMagStripeControlSample1 ] && ! server_up; then
   mono MUGRemoteServer.exe > MUGRemoteServer.log 2>&1 &
   server_pid=$!
-  trap 'kill $server_pid 2>/dev/null' EXIT
+  trap 'kill $server_pid 2>/dev/null; wait $server_pid 2>/dev/null' EXIT
   for _ in $(seq 50); do server_up && break; sleep 0.2; done
 fi
 if [ -z "${DISPLAY:-}" ]; then

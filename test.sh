@@ -12,7 +12,7 @@ server_up() { (exec 3<>/dev/tcp/127.0.0.1/18080) 2>/dev/null; }
 if server_up; then echo "Using the MUGRemoteServer already listening on 127.0.0.1:18080."; else
   (cd bin && exec mono MUGRemoteServer.exe > MUGRemoteServer.log 2>&1) &
   server_pid=$!
-  trap 'kill $server_pid 2>/dev/null' EXIT
+  trap 'kill $server_pid 2>/dev/null; wait $server_pid 2>/dev/null' EXIT
   for _ in $(seq 50); do server_up && break; sleep 0.2; done
 fi
 (cd bin && timeout 2400 xvfb-run -a mono "$runner" $assemblies -parallel none -noshadow -xml ../test-results.xml "$@")

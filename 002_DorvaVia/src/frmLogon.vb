@@ -1,5 +1,5 @@
 Imports JalmeLio
-Imports RENSAFENCommXML
+Imports MUGPDACommXML
 
 ''' <summary>
 ''' Logon dialog. Display returns the chosen user, password and site code, with a success flag of 1
@@ -196,7 +196,7 @@ PROC_ERR:
     End Sub
 
     Private Function GetSites() As Integer
-        Dim oCommXML As clsRENSAFENCommXML
+        Dim oCommXML As clsMUGPDACommXML
         Dim lRetVal As Integer
 
         On Error GoTo PROC_ERR
@@ -204,7 +204,7 @@ PROC_ERR:
         ' Returns 0 on success. Otherwise it returns 1 and leaves the message in m_sLastError.
         GetSites = 1
 
-        oCommXML = New clsRENSAFENCommXML
+        oCommXML = New clsMUGPDACommXML
         With oCommXML
             .CommURL = m_sCommURL
             .SQLServer = m_sSQLServer
@@ -283,9 +283,9 @@ PROC_ERR:
             lLeft As Long, _
             lTop As Long, _
             lHeight As Long
-        Dim oDisplayForm As RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        Dim oDisplayForm As MUGPDADisplayForm.clsMUGPDADisplayForm
 
-        oDisplayForm = New RENSAFENDisplayForm.clsRENSAFENDisplayForm
+        oDisplayForm = New MUGPDADisplayForm.clsMUGPDADisplayForm
         oDisplayForm.GetWorkingDimensions(Me, lTop, lLeft, lWidth, lHeight, InputPanel1)
 
         ' Stacks each field 8 pixels below the previous one, starting 8 below the working-area
@@ -439,7 +439,7 @@ PROC_ERR:
         Dim oParams As Collection, _
                 oParam As clsCommDBParam, _
                 lRetVal As Integer
-        Dim oCommXML As clsRENSAFENCommXML
+        Dim oCommXML As clsMUGPDACommXML
 
         On Error GoTo PROC_ERR
 
@@ -476,7 +476,7 @@ PROC_ERR:
         oParam = New clsCommDBParam("Password", 3, False, txtPassword.Text, Nothing, False)
         oParams.Add(oParam)
 
-        oCommXML = New clsRENSAFENCommXML
+        oCommXML = New clsMUGPDACommXML
 
         With oCommXML
             .CommURL = m_sCommURL
