@@ -1,7 +1,7 @@
 Imports System.IO
 Imports System.Reflection
 Public Class clsImportUI
-  Inherits MUGPDAIFImportUI.clsIFImportUI
+  Implements MUGPDAIFImportUI.clsIFImportUI
   ''' <summary>
   ''' The folder of this assembly's code base, with a trailing backslash so a file name can be
   ''' appended directly.
@@ -18,7 +18,7 @@ Public Class clsImportUI
     MUGPDAImportType_Finger = 2
   End Enum
   Private m_sCommURL As String
-  Property CommURL() As String
+  Property CommURL() As String Implements MUGPDAIFImportUI.clsIFImportUI.CommURL
     Get
       CommURL = m_sCommURL
     End Get
@@ -27,7 +27,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sSQLServer As String
-  Property SQLServer() As String
+  Property SQLServer() As String Implements MUGPDAIFImportUI.clsIFImportUI.SQLServer
     Get
       SQLServer = m_sSQLServer
     End Get
@@ -36,7 +36,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sDSN As String
-  Property DSN() As String
+  Property DSN() As String Implements MUGPDAIFImportUI.clsIFImportUI.DSN
     Get
       DSN = m_sDSN
     End Get
@@ -45,7 +45,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sDBUserName As String
-  Property DBUserName() As String
+  Property DBUserName() As String Implements MUGPDAIFImportUI.clsIFImportUI.DBUserName
     Get
       DBUserName = m_sDBUserName
     End Get
@@ -54,7 +54,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sDBPassword As String
-  Property DBPassword() As String
+  Property DBPassword() As String Implements MUGPDAIFImportUI.clsIFImportUI.DBPassword
     Get
       DBPassword = m_sDBPassword
     End Get
@@ -63,7 +63,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sSite As String = ""
-  Property Site() As String
+  Property Site() As String Implements MUGPDAIFImportUI.clsIFImportUI.Site
     Get
       Site = m_sSite
     End Get
@@ -72,7 +72,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sSI_ID As String = ""
-  Property SI_ID() As String
+  Property SI_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.SI_ID
     Get
       SI_ID = m_sSI_ID
     End Get
@@ -81,7 +81,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sUserName As String = ""
-  Property UserName() As String
+  Property UserName() As String Implements MUGPDAIFImportUI.clsIFImportUI.UserName
     Get
       UserName = m_sUserName
     End Get
@@ -90,7 +90,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sPassword As String = ""
-  Property Password() As String
+  Property Password() As String Implements MUGPDAIFImportUI.clsIFImportUI.Password
     Get
       Password = m_sPassword
     End Get
@@ -99,7 +99,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sTop_D_ID As String = ""
-  Property Top_D_ID() As String
+  Property Top_D_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.Top_D_ID
     Get
       Top_D_ID = m_sTop_D_ID
     End Get
@@ -108,7 +108,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sParent_D_ID As String = ""
-  Property Parent_D_ID() As String
+  Property Parent_D_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.Parent_D_ID
     Get
       Parent_D_ID = m_sParent_D_ID
     End Get
@@ -117,7 +117,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sD_ID As String = ""
-  Property D_ID() As String
+  Property D_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.D_ID
     Get
       D_ID = m_sD_ID
     End Get
@@ -126,7 +126,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sTop_R_ID As String = ""
-  Property Top_R_ID() As String
+  Property Top_R_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.Top_R_ID
     Get
       Top_R_ID = m_sTop_R_ID
     End Get
@@ -135,7 +135,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sParent_R_ID As String = ""
-  Property Parent_R_ID() As String
+  Property Parent_R_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.Parent_R_ID
     Get
       Parent_R_ID = m_sParent_R_ID
     End Get
@@ -144,7 +144,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sR_ID As String = ""
-  Property R_ID() As String
+  Property R_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.R_ID
     Get
       R_ID = m_sR_ID
     End Get
@@ -153,7 +153,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sF_ID As String = ""
-  Property F_ID() As String
+  Property F_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.F_ID
     Get
       F_ID = m_sF_ID
     End Get
@@ -162,7 +162,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sFI_ID As String = ""
-  Property FI_ID() As String
+  Property FI_ID() As String Implements MUGPDAIFImportUI.clsIFImportUI.FI_ID
     Get
       FI_ID = m_sFI_ID
     End Get
@@ -171,7 +171,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_bReturnImageByteArrayToCaller As Boolean = False
-  Property ReturnImageByteArrayToCaller() As Boolean
+  Property ReturnImageByteArrayToCaller() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.ReturnImageByteArrayToCaller
     Get
       ReturnImageByteArrayToCaller = m_bReturnImageByteArrayToCaller
     End Get
@@ -180,7 +180,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_oImageByteArray() As Byte = Nothing
-  Property ImageByteArray() As Byte()
+  Property ImageByteArray() As Byte() Implements MUGPDAIFImportUI.clsIFImportUI.ImageByteArray
     Get
       ImageByteArray = m_oImageByteArray
     End Get
@@ -189,7 +189,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_eImageType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
-  Property ImageType() As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
+  Property ImageType() As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType Implements MUGPDAIFImportUI.clsIFImportUI.ImageType
     Get
       ImageType = m_eImageType
     End Get
@@ -198,7 +198,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sFinger As String = ""
-  Property Finger() As String
+  Property Finger() As String Implements MUGPDAIFImportUI.clsIFImportUI.Finger
     Get
       Finger = m_sFinger
     End Get
@@ -211,7 +211,7 @@ Public Class clsImportUI
   ''' screen unchanged.
   ''' </summary>
   Private m_bCompress As Boolean = True
-  Property Compress() As Boolean
+  Property Compress() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.Compress
     Get
       Compress = m_bCompress
     End Get
@@ -221,7 +221,7 @@ Public Class clsImportUI
   End Property
 
   Private m_bLocal As Boolean = False
-  Property Local() As Boolean
+  Property Local() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.Local
     Get
       Local = m_bLocal
     End Get
@@ -230,7 +230,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_bKeepAlive As Boolean = False
-  Property KeepAlive() As Boolean
+  Property KeepAlive() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.KeepAlive
     Get
       KeepAlive = m_bKeepAlive
     End Get
@@ -239,7 +239,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_bLimitFingers As Boolean = False
-  Property LimitFingers() As Boolean
+  Property LimitFingers() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.LimitFingers
     Get
       LimitFingers = m_bLimitFingers
     End Get
@@ -248,7 +248,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_sLimitedFingers() As String
-  Property LimitedFingers() As String()
+  Property LimitedFingers() As String() Implements MUGPDAIFImportUI.clsIFImportUI.LimitedFingers
     Get
       LimitedFingers = m_sLimitedFingers
     End Get
@@ -257,7 +257,7 @@ Public Class clsImportUI
     End Set
   End Property
   Private m_iNumLimitedFingers As Integer = 0
-  Property NumLimitedFingers() As Integer
+  Property NumLimitedFingers() As Integer Implements MUGPDAIFImportUI.clsIFImportUI.NumLimitedFingers
     Get
       NumLimitedFingers = m_iNumLimitedFingers
     End Get
@@ -291,7 +291,7 @@ Public Class clsImportUI
   Private m_bImportUIInited As Boolean = False
   Private m_sLastHardware As String = ""
   Private m_eLastDisplayType As MUGPDAImportType = 0
-  Public Function Display() As Boolean
+  Public Function Display() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.Display
     On Error GoTo ErrorHandler
 
     Dim bKeepAlive As Boolean
@@ -477,7 +477,7 @@ ErrorHandler:
   ''' Releases a capture screen kept alive by Display and clears the reuse state, so the next
   ''' Display builds a new screen. When no screen is held, only the reuse state is reset.
   ''' </summary>
-  Public Function DeInit() As Integer
+  Public Function DeInit() As Integer Implements MUGPDAIFImportUI.clsIFImportUI.DeInit
     If Not m_oIFImportUI Is Nothing Then
       m_oIFImportUI.DeInit()
       m_oIFImportUI = Nothing
