@@ -15,6 +15,7 @@ Module Program
             Case "compress" : Return Images.Compress(If(args.Length > 1, args(1), Nothing))
             Case "match" : Return Matchers.Match(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
             Case "record" : Return Records.Record(If(args.Length > 1, args(1), Nothing))
+            Case "images" : Return Records.Images(If(args.Length > 1, args(1), Nothing))
             Case "match" : Return Matchers.Match(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
             Case "logon" : Return Logon.Display(If(args.Length > 1, args(1), "officer"), If(args.Length > 2, args(2), "badge123"))
             Case "logon2" : Return Logon.Display2(If(args.Length > 1, args(1), "clerk"), If(args.Length > 2, args(2), "records1"))

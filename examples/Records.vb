@@ -73,4 +73,45 @@ Module Records
         Return 0
     End Function
 
+    ' The viewer on Jane Roe's two images: shows the first, pages to the second, then closes.
+    Function Images(ByVal sURL As String) As Integer
+        Dim sColumns() As String = Nothing
+        Dim sData() As String = Nothing
+        Dim lRows As Long
+        Dim iStep As Integer = 0
+
+        Dim oRecordDB As DranoBex.clsDranoBex = NewRecordDB(If(sURL, DEFAULT_URL))
+        oRecordDB.R_ID = "2"
+        If Not Check(oRecordDB.Init(), oRecordDB, "Init") Then Return 1
+        If Not Check(oRecordDB.Retrieve(sColumns, sData, lRows), oRecordDB, "Retrieve") Then Return 1
+
+        Dim oViewer As New MelnoNia.clsMelnoNia
+        With oViewer
+            .CommURL = If(sURL, DEFAULT_URL)
+            .Site = "HQ"
+            .UserName = "officer"
+            .Top_D_ID = "1"
+            .D_ID = "2"
+            .Top_R_ID = "1"
+            .Parent_R_ID = "1"
+            .R_ID = "2"
+            .RecordDB = oRecordDB
+        End With
+
+        ' Pages on its own every 2.5 s once the viewer is loaded (Cancel enabled): Next, then Cancel.
+        Dim oTimer As New Timer With {.Interval = 2500, .Enabled = True}
+        AddHandler oTimer.Tick, Sub()
+                                    Dim frm As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Name = "frmImage")
+                                    If frm Is Nothing OrElse Not frm.Controls("btnCancel").Enabled Then Exit Sub
+                                    Console.WriteLine(frm.Controls("lblImagesCount").Text & ": " & frm.Controls("lblObjectCategory").Text)
+                                    iStep += 1
+                                    Dim btn As Button = frm.Controls(If(iStep = 1, "btnNext", "btnCancel"))
+                                    If Not btn.Enabled Then btn = frm.Controls("btnCancel")
+                                    If btn.Name = "btnCancel" Then oTimer.Enabled = False
+                                    btn.PerformClick()
+                                End Sub
+        oViewer.Display()
+        Return If(iStep = 2, 0, 1)
+    End Function
+
 End Module
