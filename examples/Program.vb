@@ -19,6 +19,7 @@ Module Program
             Case "match" : Return Matchers.Match(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
             Case "logon" : Return Logon.Display(If(args.Length > 1, args(1), "officer"), If(args.Length > 2, args(2), "badge123"))
             Case "logon2" : Return Logon.Display2(If(args.Length > 1, args(1), "clerk"), If(args.Length > 2, args(2), "records1"))
+            Case "import" : Return ImportUI.Import(If(args.Length > 1, args(1), "finger"), If(args.Length > 2, args(2), Nothing))
             Case Else
                 Console.WriteLine("Examples.exe COMMAND: status")
                 Return 2
