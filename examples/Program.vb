@@ -20,6 +20,9 @@ Module Program
             Case "logon" : Return Logon.Display(If(args.Length > 1, args(1), "officer"), If(args.Length > 2, args(2), "badge123"))
             Case "logon2" : Return Logon.Display2(If(args.Length > 1, args(1), "clerk"), If(args.Length > 2, args(2), "records1"))
             Case "import" : Return ImportUI.Import(If(args.Length > 1, args(1), "finger"), If(args.Length > 2, args(2), Nothing))
+            Case "import-finger-mc75" : Return FingerMC75.ImportFinger(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
+            Case "finger-new" : Return FingerMC75.FingerNew(If(args.Length > 1, args(1), Nothing), If(args.Length > 2, args(2), Nothing))
+            Case "quality" : Return FingerMC75.Quality(If(args.Length > 1, args(1), Nothing))
             Case Else
                 Console.WriteLine("Examples.exe COMMAND: status")
                 Return 2

@@ -318,7 +318,7 @@ namespace GarleTix
 		private string m_sR_ID = "";
 		private string m_sF_ID = "";
 		private string m_sFI_ID = "";
-		private clsIFImportUI.MUGPDAImageType m_eImageType = clsIFImportUI.MUGPDAImageType.BMP;
+		private clsIFImportUI.MUGPDAImageType m_eImageType = clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP;
 		private string m_sFinger = "";
 		private bool m_bReturnImageByteArrayToCaller;
 		private byte[] m_oImageByteArray;

@@ -9,12 +9,12 @@ using System.IO;
 using System.Reflection;
 
 using LordaRel;
-using RENSAFENCommXML;
-using RENSAFENImageConvert;
+using MUGPDACommXML;
+using MUGPDAImageConvert;
 using JalmeLio;
-using RENSAFENHuffman;
+using MUGPDAHuffman;
 using MUGPDAFPQualityCheck;
-using RENSAFENFingerSelect;
+using MUGPDAFingerSelect;
 using MUGPDAIFImportUI;
 
 namespace GarleTix
@@ -112,7 +112,7 @@ namespace GarleTix
         /// </summary>
         private JalmeLio.clsJalmeLio m_oJalmeLio = new JalmeLio.clsJalmeLio();
 
-        public MUGPDAIFImportUI.clsIFImportUI.RENSAFENImageType m_eImageType;
+        public MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType m_eImageType;
 
         /// <summary>
         /// Input: the finger code to preselect, with "" meaning Right Index. Output in return mode:
@@ -1219,12 +1219,12 @@ namespace GarleTix
         /// </summary>
         private int SaveFingerprint()
         {
-            clsRENSAFENImageConvert oRENSAFENImageConvert = new clsRENSAFENImageConvert();
+            clsMUGPDAImageConvert oRENSAFENImageConvert = new clsMUGPDAImageConvert();
             string sImageType;
             System.IO.FileStream oFileStream;
             byte[] bImageByteArray;
-            clsRENSAFENCommXML oRENSAFENCommXML;
-            RENSAFENHuffman.clsRENSAFENHuffman oRENSAFENHuffman = new RENSAFENHuffman.clsRENSAFENHuffman();
+            clsMUGPDACommXML oRENSAFENCommXML;
+            MUGPDAHuffman.clsMUGPDAHuffman oRENSAFENHuffman = new MUGPDAHuffman.clsMUGPDAHuffman();
             int iResult;
             double lMaxSampleValue=0;
             string sStep = "begin";
@@ -1254,7 +1254,7 @@ namespace GarleTix
                 m_oJalmeLio.DisplayStatus(this.Text, "Saving Image");
                 m_oJalmeLio.DisplayStatus(this.Text, "Processing Image");
 
-                iResult = oRENSAFENImageConvert.ConvertImage(m_sFileName + ".bmp", clsIFImportUI.RENSAFENImageType.BMP, m_eImageType, 0, 0, 0, 0, ref lMaxSampleValue);
+                iResult = oRENSAFENImageConvert.ConvertImage(m_sFileName + ".bmp", clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP, m_eImageType, 0, 0, 0, 0, ref lMaxSampleValue);
                 if (iResult != 0)
                 {
                     m_oJalmeLio.HideStatus();
@@ -1310,7 +1310,7 @@ namespace GarleTix
                 else if (m_bReturnImageByteArrayToCaller == false)
                 {
                     m_oJalmeLio.DisplayStatus(this.Text, "Sending Print to Database");
-                    oRENSAFENCommXML = new clsRENSAFENCommXML();
+                    oRENSAFENCommXML = new clsMUGPDACommXML();
 
                     oRENSAFENCommXML.CommURL = m_sCommURL;
                     oRENSAFENCommXML.SQLServer = m_sSQLServer;
@@ -1622,7 +1622,7 @@ namespace GarleTix
 
         private void txtFinger_Click(object sender, System.EventArgs e)
         {
-            clsRENSAFENFingerSelect oRENSAFENFingerSelect = new clsRENSAFENFingerSelect();
+            clsMUGPDAFingerSelect oRENSAFENFingerSelect = new clsMUGPDAFingerSelect();
             bool iResult = false;
 
             // A pending OK/key flag consumes this click without opening the selector.

@@ -1432,7 +1432,7 @@ namespace GarleTix
 				sBadCode = "convert";
 				// The conversion reads MUGPDAFinger.bmp and is expected to write
 				// MUGPDAFinger.<ext> beside it.
-				iResult = oMUGPDAImageConvert.ConvertImage((m_sFileName + ".bmp"), clsIFImportUI.MUGPDAImageType.MUGPDA_Image_BMP, m_eImageType, 0, 0, 0, 0, ref fImageWidthMillimeters);
+				iResult = oMUGPDAImageConvert.ConvertImage((m_sFileName + ".bmp"), clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP, m_eImageType, 0, 0, 0, 0, ref fImageWidthMillimeters);
 				if (iResult != 0)
 				{
 					m_oJalmeLio.HideStatus();
