@@ -4,7 +4,7 @@ Public Class JalmeLioTests
     Public Sub DisplayStatusShowsCentredPopupAndHideStatusHidesIt()
         Dim oStatus As New JalmeLio.clsJalmeLio
         oStatus.DisplayStatus("Saving", "Connecting")
-        Dim frm As Form = Application.OpenForms.Cast(Of Form).Single(Function(f) f.Name = "frmDisplayStatus")
+        Dim frm As Form = CType(GetType(JalmeLio.clsJalmeLio).GetField("m_frmDisplayStatus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oStatus), Form)
         Assert.True(frm.Visible)
         Assert.Equal("Saving", frm.Text)
         Assert.Equal("Connecting ...", frm.Controls.Find("lblStatus", True)(0).Text)
