@@ -135,10 +135,17 @@ Public Class MelnoNiaTests
         ' The camera (MC75) has taken camera.jpg (portrait); OK saves it for the record and field.
         FormDriver.WhenShown(Function(f) f.Visible AndAlso f.Name = "frmImageImport" AndAlso FormDriver.Find(Of Button)(f, "btnOK").Enabled,
                              Sub(f) FormDriver.PressKey(FormDriver.Find(Of Button)(f, "btnOK"), Keys.Enter))
-        With Viewer("officer", "2", oRecordDB.R_ID)
-            .RecordDB = oRecordDB
-            .Display()
-        End With
+        Dim sIni As String = Path.Combine(Path.GetDirectoryName(GetType(LordaRel.clsDevice).Assembly.Location), "MUGPDAWkst.ini")
+        Dim sSaved As String = File.ReadAllText(sIni)
+        Try
+            File.WriteAllText(sIni, Text.RegularExpressions.Regex.Replace(sSaved, "(?m)^Hardware=[^\r\n]*", "Hardware=MC75"))
+            With Viewer("officer", "2", oRecordDB.R_ID)
+                .RecordDB = oRecordDB
+                .Display()
+            End With
+        Finally
+            File.WriteAllText(sIni, sSaved)
+        End Try
         Assert.Equal("An Image is already stored in that Field.  The image must be deleted before another can be taken.", sMessage())
         Assert.Equal({"Image 1 of 1|Scar, mark or tattoo|False|False|40", "Image 1 of 2|Scar, mark or tattoo|False|True|40", "Image 2 of 2|Mugshot|True|False|180"}, oSeen)
     End Sub
