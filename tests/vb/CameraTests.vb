@@ -12,6 +12,18 @@ Public Class CameraTests
         GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(oControl, {New KeyEventArgs(eKey)})
     End Sub
 
+    ''' <summary>Answers a message box and cancels the form, so a failure ends the test.</summary>
+    Private Shared Function CancelOnMessage() As Func(Of String)
+        Dim sText As String = Nothing
+        FormDriver.WhenShown(Function(f) f.Visible AndAlso f.GetType().Name = "MessageBoxForm",
+                             Sub(f)
+                                 sText = FormDriver.MessageText(f)
+                                 f.DialogResult = DialogResult.OK
+                                 FormDriver.WhenShown(Function(g) IsCaptureForm(g, "btnCancel"), Sub(g) CType(FindControl(g, "btnCancel"), Button).PerformClick())
+                             End Sub)
+        Return Function() sText
+    End Function
+
     Private Shared Function Photo(ByVal f As Form) As Image
         Return CType(FindControl(f, "pbImage"), PictureBox).Image
     End Function
@@ -34,10 +46,11 @@ Public Class CameraTests
                                  oSecond = Photo(f).Size
                                  PressKey(FindControl(f, "btnOK"), Keys.Enter)
                              End Sub)
+        Dim oMessage As Func(Of String) = CancelOnMessage()
         Dim oImport As MUGPDAIFImportUI.clsIFImportUI = New DorleTec.clsDorleTec With {.ReturnImageByteArrayToCaller = True}
         Dim sCmp As String = Path.Combine(sOther, "photo.cmp")
         Try
-            Assert.True(oImport.Display())
+            Assert.True(oImport.Display(), oMessage())
             Assert.Equal("Symbol Image Import", sTitle)
             Assert.Equal(New Size(240, 320), oFirst)
             Assert.Equal(New Size(50, 100), oSecond)
@@ -95,7 +108,12 @@ Public Class CameraTests
         FormDriver.WhenShown(Function(f) IsCaptureForm(f, "btnOK"), Sub(f) CType(FindControl(f, "btnOK"), Button).PerformClick())
         Dim oImport As MUGPDAIFImportUI.clsIFImportUI = New DorleTec.clsDorleTec With {.CommURL = RemoteServer.URL, .Site = "HQ", .SI_ID = "1",
             .UserName = "officer", .Top_D_ID = "1", .Parent_D_ID = "1", .D_ID = "2", .Top_R_ID = "1", .Parent_R_ID = "1", .R_ID = "50", .F_ID = "4"}
-        Assert.True(oImport.Display())
+        Dim oMessage As Func(Of String) = CancelOnMessage()
+        Try
+            Assert.True(oImport.Display(), oMessage())
+        Finally
+            FormDriver.Reset()
+        End Try
 
         Dim oComm As New MUGPDACommXML.clsMUGPDACommXML With {.CommURL = RemoteServer.URL}
         Dim cParams As New Collection From {New MUGPDACommXML.clsCommDBParam("D_ID", 1, False, "2", vbNullString), New MUGPDACommXML.clsCommDBParam("R_ID", 2, False, "50", vbNullString)}
