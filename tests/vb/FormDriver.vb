@@ -59,6 +59,15 @@ Public Class FormDriver
         Return CType(f.Controls.Find(sName, True)(0), T)
     End Function
 
+    ' A test whose check throws on some other open form does not stop the driver.
+    Private Shared Function Accepts(ByVal oAccept As Func(Of Form, Boolean), ByVal f As Form) As Boolean
+        Try
+            Return oAccept.Invoke(f)
+        Catch
+            Return False
+        End Try
+    End Function
+
     Public Shared Function MessageText(ByVal f As Form) As String
         Return CStr(f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f))
     End Function
@@ -72,7 +81,7 @@ Public Class FormDriver
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             ' A form is acted on once it has been open for 700 ms, so that its own start-up
             ' timers have run.
-            If oStep.Key.Invoke(f) Then
+            If Accepts(oStep.Key, f) Then
                 If Not m_oSeen.ContainsKey(f) Then m_oSeen(f) = DateTime.Now
                 If (DateTime.Now - m_oSeen(f)).TotalMilliseconds >= 700 Then
                     m_oSteps.Dequeue()

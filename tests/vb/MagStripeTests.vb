@@ -58,7 +58,7 @@ Public Class MagStripeSampleTests
                                      sStatus = FormDriver.Find(Of StatusBar)(f, "StatusBar1").Text
                                      File.AppendAllText(sFile, "card 12" & Environment.NewLine)
                                  End Sub)
-            FormDriver.WhenShown(Function(f) FormDriver.Find(Of ListBox)(f, "listBox1").Items.Contains("card 12"),
+            FormDriver.WhenShown(Function(f) f.Visible AndAlso f.Text = CAPTION AndAlso FormDriver.Find(Of ListBox)(f, "listBox1").Items.Contains("card 12"),
                                  Sub(f)
                                      oItems = FormDriver.Find(Of ListBox)(f, "listBox1").Items.Cast(Of String).ToArray()
                                      FormDriver.Find(Of Button)(f, "ButtonExit").PerformClick()
