@@ -4,7 +4,7 @@
 set -u
 cd "$(dirname "$0")"
 bash build.sh || exit 1
-runner="$HOME/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
+runner="$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')xunit.runner.console/2.9.3/tools/net472/xunit.console.exe"
 assemblies=$(cd bin && ls Tests.VB.dll Tests.CS.dll 2>/dev/null)
 rm -f test-results-*.xml
 # The remote-server stand-in, with a fresh database, for the tests (unless one already listens).
