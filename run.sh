@@ -19,8 +19,12 @@ if [ "$name" != VBMagStripeControlSample1 ] && ! server_up; then
   trap 'kill $server_pid 2>/dev/null; wait $server_pid 2>/dev/null' EXIT
   for _ in $(seq 50); do server_up && break; sleep 0.2; done
 fi
+# After an update MUGPDAUpdate.exe (bin/MUStaging) starts bin/MobileID.exe again: the server and
+# the display stay until both have ended too.
+program='mono "$0.exe" "$@"; rc=$?
+while pgrep -f "$PWD/(MUStaging/MUGPDAUpdate|$0)\.exe" > /dev/null; do sleep 1; done; exit $rc'
 if [ -z "${DISPLAY:-}" ]; then
-  xvfb-run -a mono "$name.exe" "$@"
+  xvfb-run -a bash -c "$program" "$name" "$@"
 else
-  mono "$name.exe" "$@"
+  bash -c "$program" "$name" "$@"
 fi

@@ -59,7 +59,12 @@ Module Images
     ' Converts a BMP (default device/finger.bmp, copied to the temp folder) to JPEG and to WSQ.
     Function Convert(ByVal sBmp As String) As Integer
         Dim sBase As String = Path.Combine(Path.GetTempPath(), "ExamplesConvert")
-        File.Copy(If(sBmp, DeviceFolder.PathOf("finger.bmp")), sBase & ".bmp", True)
+        Dim sIn As String = If(sBmp, DeviceFolder.PathOf("finger.bmp"))
+        If Not File.Exists(sIn) Then
+            Console.WriteLine("File not found: " & sIn)
+            Return 1
+        End If
+        File.Copy(sIn, sBase & ".bmp", True)
         Dim oConvert As New MUGPDAImageConvert.clsMUGPDAImageConvert
         For Each eType As MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType In {MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.MUGPDAImageType_JPEG, MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.MUGPDAImageType_WSQ}
             If oConvert.ConvertImage(sBase & ".bmp", MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP, eType, 0, 0, 0, 0, 0) <> 0 Then

@@ -111,17 +111,17 @@ namespace MobileID
                 return 1;
             }
 
+            this.Text = string.Concat(APP_TITLE, " - ", m_sUserName);
+
+            if (ReadServerSettingsDeviceSpecific() != 0)
+                Interaction.MsgBox(m_sLastError, MsgBoxStyle.OkOnly, this.Text);
+
             if (m_bRememberLastUsername)
             {
                 byte[] baName = System.Text.Encoding.UTF8.GetBytes(m_sUserName);
                 if (WriteFile(m_sPath + LAST_USERNAME_FILE, ref baName) != 0)
                     Interaction.MsgBox(m_sLastError, MsgBoxStyle.OkOnly, this.Text);
             }
-
-            this.Text = string.Concat(APP_TITLE, " - ", m_sUserName);
-
-            if (ReadServerSettingsDeviceSpecific() != 0)
-                Interaction.MsgBox(m_sLastError, MsgBoxStyle.OkOnly, this.Text);
 
             return 0;
         }

@@ -87,6 +87,25 @@ namespace Tests
         }
 
         [Fact]
+        public void TheServersRememberLastUsernameFalseLeavesTheLastUsernameAsItWas()
+        {
+            string sServerFile = Path.Combine(BIN, "FIO", "MobileID.cfg.MC75SN0042");
+            string sSaved = File.ReadAllText(sServerFile);
+            KeepingLastUsername(() =>
+            {
+                File.WriteAllText(Path.Combine(BIN, "LastUsername.txt"), "officer");
+                File.WriteAllText(sServerFile, sSaved.Replace("Remember Last Username = TRUE", "Remember Last Username = FALSE"));
+                try
+                {
+                    Logon("clerk", "records1");
+                    Assert.Equal(0, Call(m_oForm, "StartUp"));
+                }
+                finally { File.WriteAllText(sServerFile, sSaved); }
+                Assert.Equal("officer", File.ReadAllText(Path.Combine(BIN, "LastUsername.txt")));
+            });
+        }
+
+        [Fact]
         public void TrainingLogonShowsTheMessageAndSkipsTheServerSettings()
         {
             KeepingLastUsername(() =>
