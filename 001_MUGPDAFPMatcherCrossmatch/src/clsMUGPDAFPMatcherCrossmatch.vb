@@ -267,11 +267,14 @@ Error_Handler:
         Dim sbTemplate2 As StringBuilder        ' Template 2 (from file 'sFileName2')
         Dim iReturn As Integer
         Dim iScore As Short                     ' Score returned from Crossmatch DLL
+        Dim sEnrolledTemplate As String = m_sFPTemplate         ' The enrolled template and its flag,
+        Dim bFingerEnrolled As Boolean = m_bFingerEnrolled      '   put back before returning
 
         ' Load template 1 from a file...
 
         iReturn = LoadTemplateFromFile(sFileName1)
         If iReturn <> 0 Then
+            m_bFingerEnrolled = bFingerEnrolled
             VerifyTemplatesFromFiles = 1
             Exit Function
         End If
@@ -285,6 +288,8 @@ Error_Handler:
 
         iReturn = LoadTemplateFromFile(sFileName2)
         If iReturn <> 0 Then
+            m_sFPTemplate = sEnrolledTemplate
+            m_bFingerEnrolled = bFingerEnrolled
             VerifyTemplatesFromFiles = 1
             Exit Function
         End If
@@ -293,6 +298,8 @@ Error_Handler:
         ' Same 2048-character limit as template 1. A longer template throws here and the call
         ' returns 1.
         sbTemplate2.Capacity = iTEMPLATESIZE
+        m_sFPTemplate = sEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
 
         iReturn = fnMatchTemplates(sbTemplate1, sbTemplate2, iScore)
         If iReturn <> 0 Then
@@ -309,6 +316,8 @@ Error_Handler:
 
 Error_Handler:
 
+        m_sFPTemplate = sEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
         m_sLastError = "Error (clsMUGPDACrossmatch.VerifyTemplatesFromFiles): " & CStr(Err.Number) & " - " & Err.Description
         VerifyTemplatesFromFiles = 1
 

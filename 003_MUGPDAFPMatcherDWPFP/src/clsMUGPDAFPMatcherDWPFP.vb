@@ -273,19 +273,27 @@ ErrHand:
         Dim sbFPTemplate As System.Text.StringBuilder
         Dim iScore As Short
         Dim lReturn As Integer = 1
+        Dim sEnrolledTemplate As String = m_sFPTemplate
+        Dim bFingerEnrolled As Boolean = m_bFingerEnrolled
 
         On Error GoTo ErrHand
 
-        ' Loading the first file replaces the enrolled template and the native matcher state, so
-        ' later verifications compare against this file, not the earlier enrollment.
+        ' Loading the first file replaces the enrolled template and the native matcher state; both
+        ' are put back before returning, so later verifications still use the earlier enrollment.
         iReturn = LoadTemplateFromFile(sFileName1)
         If iReturn <> 0 Then
+            m_sFPTemplate = sEnrolledTemplate
+            m_bFingerEnrolled = bFingerEnrolled
+            If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), sbErrorMsg, lErrorMsgLength)
             Return lReturn
         End If
 
         ' No enrollment check is needed here, because the load above sets the enrolled state.
         iReturn = LoadFileToBuffer(sFileName2, sPassData)
         If iReturn <> 0 Then
+            m_sFPTemplate = sEnrolledTemplate
+            m_bFingerEnrolled = bFingerEnrolled
+            If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), sbErrorMsg, lErrorMsgLength)
             Return lReturn
         End If
 
@@ -293,6 +301,9 @@ ErrHand:
         sbFPTemplate.Capacity = m_iMaxTemplateSize
 
         iReturn = DWPFP_MatchNextTemplate(sbFPTemplate, sbErrorMsg, lErrorMsgLength)
+        m_sFPTemplate = sEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
+        If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), sbErrorMsg, lErrorMsgLength)
         If iReturn < 0 Then
             m_sLastError = "Error verifying templates: " & sbErrorMsg.ToString()
             Return lReturn
@@ -303,6 +314,9 @@ ErrHand:
 
         Return 0
 ErrHand:
+        m_sFPTemplate = sEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
+        If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), sbErrorMsg, lErrorMsgLength)
         m_sLastError = "Error (clsMUGPDAFPMatcherDWPFP.VerifyTemplatesFromFiles): " & Err.Number & " - " & Err.Description
         Return lReturn
     End Function
@@ -326,10 +340,8 @@ ErrHand:
             Return lReturn
         End If
 
-        iReturn = LoadFileToBuffer(sFileName, sBmp)
-        If iReturn <> 0 Then
-            Return lReturn
-        End If
+        ' The bitmap's bytes, one character each, unchanged.
+        sBmp = System.Text.Encoding.GetEncoding(28591).GetString(File.ReadAllBytes(sFileName))
 
         sbBmp = New System.Text.StringBuilder(sBmp)
 
@@ -368,8 +380,8 @@ ErrHand:
 End Class
 
 ''' <summary>
-''' Passes the BMP text as ANSI char* with its embedded NUL characters, as desktop .NET does;
-''' Mono's own ANSI marshalling stops at the first NUL.
+''' Passes the BMP text as char*, one byte a character, with its embedded NUL characters; Mono's
+''' own ANSI marshalling stops at the first NUL.
 ''' </summary>
 Friend Class clsAnsiTextMarshaler
     Implements System.Runtime.InteropServices.ICustomMarshaler
@@ -379,7 +391,7 @@ Friend Class clsAnsiTextMarshaler
     End Function
 
     Public Function MarshalManagedToNative(ByVal oManaged As Object) As IntPtr Implements System.Runtime.InteropServices.ICustomMarshaler.MarshalManagedToNative
-        Dim abText() As Byte = System.Text.Encoding.Default.GetBytes(oManaged.ToString() & ChrW(0))
+        Dim abText() As Byte = System.Text.Encoding.GetEncoding(28591).GetBytes(oManaged.ToString() & ChrW(0))
         Dim pNative As IntPtr = System.Runtime.InteropServices.Marshal.AllocHGlobal(abText.Length)
         System.Runtime.InteropServices.Marshal.Copy(abText, 0, pNative, abText.Length)
         Return pNative

@@ -369,6 +369,9 @@ Public Class frmImageImport
         m_bCameraInited = False
         m_bImageCaptured = False
 
+        ' A .bmp left by an earlier session is no capture of this one.
+        If System.IO.File.Exists(m_sFileName + ".bmp") Then System.IO.File.Delete(m_sFileName + ".bmp")
+
         'disable inputpanel
         sStep = "inputpanel"
         ' Restored from m_bInputPanelEnabled in frmImageImport_Closing.
@@ -619,6 +622,7 @@ ErrorHandler:
         'display
         sStep = "show"
         res = oCaptureDialog.ShowDialog()
+        oCaptureDialog.Dispose()
         sStep = "if"
         ' Any other result leaves the previous image and the .bmp on disk unchanged.
         If res = Windows.Forms.DialogResult.OK Then
@@ -652,18 +656,21 @@ ErrorHandler:
 
         'get image and rotate
         Dim bmp As System.Drawing.Bitmap
+        Dim bmpCaptured As New System.Drawing.Bitmap(sImagePath)
         'if CN70 do not need to rotate image
         If String.Compare(m_oDevice.GetHardware, "CN70", True) = 0 Then
             ' Rotated by Zero so that both device branches produce their bitmap through the same
             ' call.
             bmp = OpenNETCF.Drawing.Imaging.ImageUtils.Rotate( _
-                New System.Drawing.Bitmap(sImagePath), _
+                bmpCaptured, _
                 RotationAngle.Zero)
         Else 'others rotate for portrait
             bmp = OpenNETCF.Drawing.Imaging.ImageUtils.Rotate( _
-                New System.Drawing.Bitmap(sImagePath), _
+                bmpCaptured, _
                 RotationAngle.Clockwise90)
         End If
+        ' Releases the jpg, which is deleted below.
+        bmpCaptured.Dispose()
         ' Example: an 800x600 capture rotated to 600 wide by 800 high gives 1.333, so a 162-wide
         ' box becomes 216 high.
         Dim dRatio As Double = bmp.Height / bmp.Width
@@ -671,6 +678,7 @@ ErrorHandler:
         'modify image height to match width while keeping aspect ratio
         pbImage.Height = pbImage.Width * dRatio
         pbImage.SizeMode = PictureBoxSizeMode.StretchImage
+        If Not pbImage.Image Is Nothing Then pbImage.Image.Dispose()
         pbImage.Image = bmp
 
         'delete jpg

@@ -762,7 +762,9 @@ ProcError:
                             If clsField.Coded = True Then
                                 clsValueList = clsField.ValueList
                                 '  This is a codes field, therefore turn the value on
-                                If clsField.MultiSelect = False Then
+                                If clsValueList Is Nothing Then
+                                    ' No code rows were loaded, so there is no value to turn on.
+                                ElseIf clsField.MultiSelect = False Then
                                     clsValue = clsValueList.FindNode(sCode)
                                     If clsValue Is Nothing Then
                                     Else
@@ -878,7 +880,9 @@ ProcError:
                             If clsField.Coded = True Then
                                 clsValueList = clsField.ValueList
                                 '  This is a codes field, therefore turn the value on
-                                If clsField.MultiSelect = False Then
+                                If clsValueList Is Nothing Then
+                                    ' No code rows were loaded, so there is no value to turn on.
+                                ElseIf clsField.MultiSelect = False Then
                                     clsValue = clsValueList.FindNode(sCode)
                                     If clsValue Is Nothing Then
                                     Else
@@ -989,7 +993,9 @@ ProcError:
                             If clsField.Coded = True Then
                                 clsValueList = clsField.ValueList
                                 '  This is a codes field, therefore turn the value on
-                                If clsField.MultiSelect = False Then
+                                If clsValueList Is Nothing Then
+                                    ' No code rows were loaded, so there is no value to turn on.
+                                ElseIf clsField.MultiSelect = False Then
                                     clsValue = clsValueList.FindNode(sCode)
                                     If clsValue Is Nothing Then
                                     Else
@@ -1735,7 +1741,7 @@ ProcError:
                     ' The value returned in the Image parameter is stored under the code VALXXX,
                     ' like other uncoded values.
                     clsValue.Value = clsCommParam.Value
-                ElseIf clsField.InsUpdProcPosition > 0 And clsField.FieldTypeCode = "MultiSelectList" Then
+                ElseIf clsField.InsUpdProcPosition > 0 And clsField.FieldTypeCode = "MultiSelectList" And Not clsValueList Is Nothing Then
                     clsCommDBXML.GetParameter(clsField.InsUpdProcPosition, clsCommParam)
                     ' Every code in the list takes the returned FI_ID, which the insert and delete
                     ' calls below send.
@@ -1765,7 +1771,7 @@ ProcError:
                 ' Only changed codes cause a call. OriginalValue ON with Value no longer ON
                 ' deletes the stored code, and a newly ON value inserts one. Each change is its
                 ' own call, so a failure part way leaves the earlier changes saved and returns 1.
-                If clsField.InsUpdProcPosition > 0 And clsField.FieldTypeCode = "MultiSelectList" Then
+                If clsField.InsUpdProcPosition > 0 And clsField.FieldTypeCode = "MultiSelectList" And Not clsValueList Is Nothing Then
                     clsValueNode = clsValueList.Head
                     Do While Not clsValueNode Is Nothing
                         Dim sOldValue As String

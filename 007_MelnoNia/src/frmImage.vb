@@ -1032,6 +1032,7 @@ ErrorHandler:
         pbImage.Left = (Me.Width - pbImage.Width) / 2
 
         pbImage.SizeMode = PictureBoxSizeMode.StretchImage
+        If Not pbImage.Image Is Nothing Then pbImage.Image.Dispose()
         pbImage.Image = oImage
 
         DisplayCurrentImage = 0
@@ -1395,6 +1396,7 @@ ErrorHandler:
 
         If lRtn Then
             m_oJalmeLio.HideStatus()
+            MsgBox(m_sLastError, MsgBoxStyle.OkOnly, Me.Text)
             Exit Sub
         End If
 

@@ -62,9 +62,10 @@ Public Class clsMUGPDAFPQualityCheck
 
         If iRetValue <> 0 Then
             sErrMsg = ""
-            ' All 256 bytes are copied one character each, so trailing zero bytes stay in the
+            ' The bytes are copied one character each, up to the first zero byte that ends the
             ' message.
             For i = 0 To (255)
+                If abyError(i) = 0 Then Exit For
                 sErrMsg = sErrMsg & ChrW(abyError(i))
             Next
             m_sLastError = "FC2 Error - (" & iRetValue.ToString & ") " & sErrMsg
@@ -81,6 +82,7 @@ Public Class clsMUGPDAFPQualityCheck
         QualityCheckFC2 = 0
         Exit Function
 ErrorHandler:
+        If Not bmpTemp Is Nothing Then bmpTemp.Dispose()
         m_sLastError = "Error (" & Me.GetType().ToString & ".QualityCheckFC2): " & Err.Number & " - " & Err.Description
         QualityCheckFC2 = 1
         Exit Function

@@ -697,7 +697,7 @@ btnCalibrate_Click_Error:
             End While
 
             sStage = "end loop"
-            If iTimeOutCount >= iTimeOuts Then
+            If iTimeOutCount > iTimeOuts Then
                 m_sLastError = "Timeout waiting for fingerprint."
                 Return 1
             End If

@@ -15,6 +15,7 @@ namespace MobileID
         {
             int functionReturnValue = 0;
             Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
+            string sTempFile = string.Concat(m_sPath, m_sSettingsFileName, "_", m_sDeviceId, ".temp");
 
             try
             {
@@ -28,7 +29,6 @@ namespace MobileID
                 functionReturnValue = 1;
                 oFio = new MUGPDAWebFIO.clsMUGPDAWebFIO();
                 bFileExists = false;
-                string sTempFile = string.Concat(m_sPath, m_sSettingsFileName, "_", m_sDeviceId, ".temp");
                 oConfigData = new LordaRel.clsConfigData();
 
                 if (m_bTraining || Operators.CompareString(m_sFIOURL, "", false) == 0 || Operators.CompareString(m_sFIOServerCfgFileName, "", false) == 0)
@@ -69,6 +69,7 @@ namespace MobileID
                 if (I != 0)
                 {
                     m_sLastError = string.Concat("Error reading settings file: ", oConfigData.GetConfigLastError());
+                    System.IO.File.Delete(sTempFile);
                     return functionReturnValue;
                 }
 
@@ -330,6 +331,7 @@ namespace MobileID
                 Microsoft.VisualBasic.CompilerServices.ProjectData.SetProjectError(excep);
                 m_sLastError = string.Concat("Error (", this.GetType().ToString(), ".ReadServerSettingsDeviceSpecific): ", Conversions.ToString(Information.Err().Number), " - ", Information.Err().Description);
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
+                System.IO.File.Delete(sTempFile);
             }
 
             return functionReturnValue;

@@ -564,6 +564,7 @@ ErrorHandler:
         ecRetVal = FingerPrintUsb.STAuthentify(sLocalHash, sRD1)
         If ecRetVal <> 0 Then
             m_sLastError = "Camera Authentify Error: " & ecRetVal.ToString
+            FingerPrintUsb.STTerminate()
             Exit Function
 
         End If
@@ -573,6 +574,7 @@ ErrorHandler:
         ecRetVal = FingerPrintUsb.STOpen(m_oSensorDesc)
         If ecRetVal <> 0 Then
             m_sLastError = "Camera Open Error: " & ecRetVal.ToString
+            FingerPrintUsb.STTerminate()
             Exit Function
         End If
 

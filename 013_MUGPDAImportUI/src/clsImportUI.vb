@@ -285,7 +285,7 @@ Public Class clsImportUI
 
   ''' <summary>
   ''' Holds the capture screen created by Display. It lives past a call only while keep-alive is in
-  ''' effect, until DeInit or a call without keep-alive drops it.
+  ''' effect, until DeInit or a call that does not reuse it releases it.
   ''' </summary>
   Private m_oIFImportUI As MUGPDAIFImportUI.clsIFImportUI
   Private m_bImportUIInited As Boolean = False
@@ -318,6 +318,8 @@ Public Class clsImportUI
         End If
       End If
     Else
+      ' A screen kept alive by an earlier call is released before another takes its place.
+      If m_bImportUIInited Then DeInit()
       ' MV100 is rejected before the display type is looked at, so no type is accepted on it.
       If String.Compare(m_oDevice.GetHardware, "MV100", True) = 0 Then
         MsgBox("MV100 not supported.", , "ImportUI")

@@ -21,15 +21,16 @@ Public Class clsJalmeLio
             Dim lLeft As Long
             Dim lTop As Long
 
-            ' The division gives a Double that is rounded into Long, e.g. (240 - 150) / 2 = 45.
-            lLeft = (Screen.PrimaryScreen.WorkingArea.Width - m_frmDisplayStatus.Width) / 2
-            lTop = (Screen.PrimaryScreen.WorkingArea.Height - m_frmDisplayStatus.Height) / 2
+            ' Centred in the working area, which may start past a taskbar. The division gives a
+            ' Double that is rounded into Long, e.g. 0 + (240 - 150) / 2 = 45.
+            lLeft = Screen.PrimaryScreen.WorkingArea.Left + (Screen.PrimaryScreen.WorkingArea.Width - m_frmDisplayStatus.Width) / 2
+            lTop = Screen.PrimaryScreen.WorkingArea.Top + (Screen.PrimaryScreen.WorkingArea.Height - m_frmDisplayStatus.Height) / 2
 
-            ' Clamp so a form larger than the working area keeps its top-left edge on screen.
-            If lLeft < 0 Then lLeft = 0
+            ' Clamp so a form larger than the working area keeps its top-left edge inside it.
+            If lLeft < Screen.PrimaryScreen.WorkingArea.Left Then lLeft = Screen.PrimaryScreen.WorkingArea.Left
             m_frmDisplayStatus.Left = lLeft
 
-            If lTop < 0 Then lTop = 0
+            If lTop < Screen.PrimaryScreen.WorkingArea.Top Then lTop = Screen.PrimaryScreen.WorkingArea.Top
             m_frmDisplayStatus.Top = lTop
 
         End If

@@ -60,7 +60,7 @@ Public Class clsMUGPDAFPMatcherIdentix
             m_sLastError = "Error enrolling: " & m_sLastError
             Exit Function
         Else
-            ' MakeTemplate also clears the flag, so it is set only after a template was produced.
+            ' The flag is set only after a template was produced.
             m_bFingerEnrolled = True
         End If
 
@@ -172,6 +172,8 @@ HandleErr:
         Dim iError As Integer
         Dim iMatchScore As Int32
         Dim oTempTemplate() As Byte
+        Dim oEnrolledTemplate() As Byte = m_oFPTemplate
+        Dim bFingerEnrolled As Boolean = m_bFingerEnrolled
 
         VerifyTemplatesFromFiles = 1
 
@@ -182,23 +184,31 @@ HandleErr:
         End If
         iError = LoadTemplateFromFile(sFileName1)
         If iError <> 0 Then
+            m_oFPTemplate = oEnrolledTemplate
+            m_bFingerEnrolled = bFingerEnrolled
             ' LoadTemplateFromFile has already set the error text.
             Exit Function
         End If
         ' ReDim in the next load allocates a new array, so this reference keeps the first file's
-        ' bytes. After the call, the second file's template stays loaded as the enrolled one.
+        ' bytes. The enrolled template and its flag are put back before returning.
         oTempTemplate = m_oFPTemplate
         iError = LoadTemplateFromFile(sFileName2)
         If iError <> 0 Then
+            m_oFPTemplate = oEnrolledTemplate
+            m_bFingerEnrolled = bFingerEnrolled
             Exit Function
         End If
 
         iMatchScore = m_oIdentixFPConverter.MatchIdentixFpTemplates(m_oFPTemplate, oTempTemplate)
         bMatch = IsMatch(iMatchScore)
+        m_oFPTemplate = oEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
 
         Return 0
 
 HandleErr:
+        m_oFPTemplate = oEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
         m_sLastError = "Error (clsMUGPDAIdentix.VerifyTemplatesFromFiles): " & CStr(Err.Number) & " - " & Err.Description
 
     End Function
@@ -221,8 +231,6 @@ HandleErr:
         If IsSoftwareLicensed() = False Then
             Exit Function
         End If
-
-        m_bFingerEnrolled = False
 
         If System.IO.File.Exists(sFileName) = False Then
             m_sLastError = "Image File does not exist for enroll - " & sFileName & "."

@@ -16,6 +16,7 @@ Public Class clsMUGPDAFingerVerifyResponse
         Dim frm As frmFingerVerifyResponse
         frm = New frmFingerVerifyResponse
         frm.Display(eFingerVerifyType, bMatch, oBitmap)
+        frm.Dispose()
         frm = Nothing
 
     End Sub

@@ -185,6 +185,7 @@ Public Class Form1
         End If
 
         Dim dpiY As Single = g.DpiY
+        g.Dispose()
 
         If frm.bInitialScale = True Then
             If (Symbol.Win32.PlatformType = "PocketPC") Then

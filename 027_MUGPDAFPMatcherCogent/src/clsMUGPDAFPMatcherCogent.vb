@@ -165,6 +165,8 @@ HandleErr:
         Dim iError As Integer
         Dim iMatchScore As Int32
         Dim oTempTemplate() As Byte
+        Dim oEnrolledTemplate() As Byte = m_oFPTemplate
+        Dim bFingerEnrolled As Boolean = m_bFingerEnrolled
 
         VerifyTemplatesFromFiles = 1
 
@@ -175,20 +177,28 @@ HandleErr:
         End If
         iError = LoadTemplateFromFile(sFileName1)
         If iError <> 0 Then
+            m_oFPTemplate = oEnrolledTemplate
+            m_bFingerEnrolled = bFingerEnrolled
             Exit Function
         End If
         oTempTemplate = m_oFPTemplate
         iError = LoadTemplateFromFile(sFileName2)
         If iError <> 0 Then
+            m_oFPTemplate = oEnrolledTemplate
+            m_bFingerEnrolled = bFingerEnrolled
             Exit Function
         End If
 
         iMatchScore = m_oCogentFPConverter.MatchCogentFpTemplates(m_oFPTemplate, oTempTemplate)
         bMatch = IsMatch(iMatchScore)
+        m_oFPTemplate = oEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
 
         Return 0
 
 HandleErr:
+        m_oFPTemplate = oEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
         m_sLastError = "Error (clsMUGPDACogent.VerifyTemplatesFromFiles): " & CStr(Err.Number) & " - " & Err.Description
 
     End Function
@@ -210,8 +220,6 @@ HandleErr:
         If IsSoftwareLicensed() = False Then
             Exit Function
         End If
-
-        m_bFingerEnrolled = False
 
         If System.IO.File.Exists(sFileName) = False Then
             m_sLastError = "Image File does not exist for enroll - " & sFileName & "."

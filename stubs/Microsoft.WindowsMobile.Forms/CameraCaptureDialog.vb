@@ -13,6 +13,7 @@ Namespace Microsoft.WindowsMobile.Forms
     End Enum
 
     Public Class CameraCaptureDialog
+        Inherits System.ComponentModel.Component
         Public Property Title As String = ""
         Public Property Mode As CameraCaptureMode
         Public Property InitialDirectory As String = ""

@@ -15,31 +15,6 @@ static void dw_message(char *sErrorMsg, const int64_t *plMaxMsg, const char *sTe
     sErrorMsg[*plMaxMsg - 1] = '\0';
 }
 
-/* 003 passes the BMP file as text read with a UTF-8 reader, in the ANSI encoding (UTF-8 on
-   Mono): each character is a byte below 0x80, a UTF-8 sequence standing for its own bytes, or
-   U+FFFD for lost bytes of 0x80 or more (taken as light grey 0xC0); any other byte is itself. */
-static long dw_text_to_bytes(const unsigned char *s, int64_t nChars, unsigned char *out)
-{
-    long i = 0, n = 0;
-    int64_t c;
-    for (c = 0; c < nChars; c++) {
-        unsigned char b = s[i];
-        int len = b >= 0xF0 && b <= 0xF4 ? 4 : b >= 0xE0 && b < 0xF0 ? 3 : b >= 0xC2 && b < 0xE0 ? 2 : 1, k;
-        for (k = 1; k < len; k++)
-            if ((s[i + k] & 0xC0) != 0x80) { len = 1; break; }
-        if (len == 3 && b == 0xEF && s[i + 1] == 0xBF && s[i + 2] == 0xBD) {
-            out[n++] = 0xC0;
-            i += 3;
-            continue;
-        }
-        if (len == 4) c++; /* two UTF-16 characters */
-        memcpy(out + n, s + i, len);
-        n += len;
-        i += len;
-    }
-    return n;
-}
-
 int fnGetMaxTemplateSize(int32_t *piMaxSize)
 {
     *piMaxSize = MAXTEMPLATESIZE;
@@ -49,13 +24,12 @@ int fnGetMaxTemplateSize(int32_t *piMaxSize)
 /* 0 with the template; 1 no 8, 24 or 32-bit BMP; 2 the template does not fit the buffer. */
 int DWPFP_ExtractTemplateFromBMP(const char *sBmp, int64_t *plBmpLength, char *sFPTemplate, int64_t *plTemplateLength, char *sErrorMsg, int64_t *plMaxMsg)
 {
-    int64_t nChars = *plBmpLength > 0 ? *plBmpLength : 0;
-    unsigned char *data = malloc(nChars * 4 + 1), *px;
-    long n = dw_text_to_bytes((const unsigned char *)sBmp, nChars, data);
+    /* 003 passes the BMP file's bytes, one byte a character. */
+    long n = *plBmpLength > 0 ? (long)*plBmpLength : 0;
+    unsigned char *px;
     int w, h, r;
 
-    px = fp_read_bmp(data, n, &w, &h);
-    free(data);
+    px = fp_read_bmp((const unsigned char *)sBmp, n, &w, &h);
     if (!px) {
         dw_message(sErrorMsg, plMaxMsg, "Not an uncompressed 8, 24 or 32-bit BMP image.");
         return 1;

@@ -180,6 +180,23 @@ namespace Tests
         }
 
         [Fact]
+        public void ReCaptureReleasesThePreviousPrint()
+        {
+            System.Drawing.Image oFirst = null;
+            FormDriver.WhenShown(Captured, f =>
+            {
+                oFirst = FormDriver.Find<PictureBox>(f, "pbImage").Image;
+                FormDriver.Find<Button>(f, "btnAction").PerformClick();
+            });
+            FormDriver.WhenShown(f => Captured(f) && FormDriver.Find<PictureBox>(f, "pbImage").Image != oFirst,
+                                 f => FormDriver.Find<Button>(f, "btnCancel").PerformClick());
+            clsIFImportUI oImport = NewImport(true);
+            Assert.False(oImport.Display());
+            Assert.Throws<ArgumentException>(() => oFirst.Width);
+            oImport.DeInit();
+        }
+
+        [Fact]
         public void NewScreenGoesLiveWhenTheReaderIsReadyCapturesAndSaves()
         {
             FormDriver.WhenShown(f => Captured(f) && FormDriver.Find<Button>(f, "btnOK").Text == "Save",
@@ -194,6 +211,29 @@ namespace Tests
             int iMarker = EnrollMarker();
             Assert.True(frm.Display());
             Assert.Equal(File.ReadAllBytes(Path.Combine(BIN, "MUGPDAFinger.bmp.cmp")), Stored(iMarker + 1));
+            frm.Dispose();
+        }
+
+        [Fact]
+        public void NewScreenReCaptureAfterSaveReleasesTheSavedPrint()
+        {
+            System.Drawing.Image oSaved = null;
+            FormDriver.WhenShown(f => Captured(f) && FormDriver.Find<Button>(f, "btnOK").Text == "Save",
+                                 f => FormDriver.Find<Button>(f, "btnOK").PerformClick());
+            FormDriver.WhenShown(f => Captured(f) && FormDriver.Find<Button>(f, "btnOK").Text == "OK", f =>
+            {
+                oSaved = FormDriver.Find<PictureBox>(f, "pbImage").Image;
+                FormDriver.Find<Button>(f, "btnAction").PerformClick();
+            });
+            FormDriver.WhenShown(f => Captured(f) && FormDriver.Find<PictureBox>(f, "pbImage").Image != oSaved,
+                                 f => FormDriver.Find<Button>(f, "btnCancel").PerformClick());
+            var frm = new frmFingerImportNew
+            {
+                m_sCommURL = URL, m_sSite = "HQ", m_sUserName = "officer", m_sD_ID = "2", m_sR_ID = "2", m_sFinger = "RT",
+                m_eImageType = clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP, m_bCompress = true
+            };
+            frm.Display();
+            Assert.Throws<ArgumentException>(() => oSaved.Width);
             frm.Dispose();
         }
     }

@@ -104,6 +104,24 @@ Public Class CameraTests
     End Sub
 
     <Fact>
+    Public Sub OKAfterACancelledFirstCaptureReturnsNoPhotoOfAnEarlierSession()
+        Using oOld As New Bitmap(30, 40)
+            oOld.Save(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MUGPDAImage.bmp"), Imaging.ImageFormat.Bmp)
+        End Using
+        Environment.SetEnvironmentVariable("MUGPDA_DEVICE_DIR", Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "CameraTestsEmpty")).FullName)
+        FormDriver.WhenShown(Function(f) IsCaptureForm(f, "btnOK"), Sub(f) CType(FindControl(f, "btnOK"), Button).PerformClick())
+        Dim oMessage As Func(Of String) = CancelOnMessage()
+        Dim oImport As MUGPDAIFImportUI.clsIFImportUI = New DorleTec.clsDorleTec With {.ReturnImageByteArrayToCaller = True}
+        Try
+            Assert.False(oImport.Display())
+            Assert.Equal("Bmp writing failed.  Bmp file does not exist.", oMessage())
+        Finally
+            FormDriver.Reset()
+            Environment.SetEnvironmentVariable("MUGPDA_DEVICE_DIR", Nothing)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub OKSendsThePhotoToTheServerWhereItCanBeFetchedBack()
         FormDriver.WhenShown(Function(f) IsCaptureForm(f, "btnOK"), Sub(f) CType(FindControl(f, "btnOK"), Button).PerformClick())
         Dim oImport As MUGPDAIFImportUI.clsIFImportUI = New DorleTec.clsDorleTec With {.CommURL = RemoteServer.URL, .Site = "HQ", .SI_ID = "1",

@@ -72,6 +72,24 @@ Public Class DranoBexTests
         Assert.Equal("2", sValue)
     End Sub
 
+    ''' <summary>Sex and Marks are coded by their CT_ID, but their code rows are withheld.</summary>
+    <Fact>
+    Public Sub CodedFieldsWithoutCodeRowsAreRetrievedAndSaved()
+        Dim sProc As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sql", "procs", "FieldsCodeRetrieveAll.sql")
+        Dim sSaved As String = File.ReadAllText(sProc)
+        Dim sValue As String = ""
+        File.WriteAllText(sProc, sSaved.Replace("ORDER BY", "AND f.Tag NOT IN ('Sex', 'Marks') ORDER BY"))
+        Try
+            Dim oRecordDB As DranoBex.clsDranoBex = Person("2")
+            Assert.Equal(0, oRecordDB.Retrieve(sColumns, sData, lRows))
+            oRecordDB.GetFieldVal("Name", sValue)
+            Assert.Equal("Jane Roe", sValue)
+            Assert.True(CLng(NewPerson("Ned Poe").R_ID) > 3)
+        Finally
+            File.WriteAllText(sProc, sSaved)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub RetrieveRefusesMoreThanOneRow()
         ' PersonRet gives every record when no R_ID is given.

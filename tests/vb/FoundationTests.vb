@@ -30,7 +30,7 @@ Public Class FingerVerifyResponseTests
         FormDriver.WhenShown("Search Response", Sub(f)
                                                     pb = FormDriver.Find(Of PictureBox)(f, "pbImage")
                                                     pb.Tag = FormDriver.Find(Of Label)(f, "lblMatch").Text
-                                                    bShown = pb.Visible
+                                                    bShown = pb.Visible AndAlso pb.Image IsNot Nothing
                                                     AddHandler f.FormClosed, Sub() bClosed = True
                                                     FormDriver.PressKey(FormDriver.Find(Of Button)(f, "btnOK"), eKey)
                                                 End Sub)
@@ -46,7 +46,6 @@ Public Class FingerVerifyResponseTests
         Dim pb As PictureBox = ShowAndClose(MUGPDAFingerVerifyResponse.clsMUGPDAFingerVerifyResponse.FingerVerifyType.FingerVerifyType_Verify, True, New Bitmap(400, 200), Keys.Enter, bShown)
         Assert.Equal("Prints Match", pb.Tag)
         Assert.True(bShown)
-        Assert.NotNull(pb.Image)
         Assert.InRange(pb.Width - 2 * pb.Height, -2, 2)
     End Sub
 

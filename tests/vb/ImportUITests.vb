@@ -114,6 +114,23 @@ Public Class ImportUITests
     End Sub
 
     <Fact>
+    Public Sub ACallWithoutKeepAliveReleasesTheKeptMC75FingerScreen()
+        WithHardware("MC75", Sub()
+                                 Dim oImportUI = ImportUI(MUGPDAImportType.MUGPDAImportType_Finger, True)
+                                 oImportUI.KeepAlive = True
+                                 Press("Cancel")
+                                 oImportUI.Display()
+                                 Dim oKept As Object = PlugIn(oImportUI)
+                                 oImportUI.KeepAlive = False
+                                 Press("Cancel")
+                                 oImportUI.Display()
+                                 Assert.Empty(m_cMessages)
+                                 ' DeInit of the kept screen drops its form.
+                                 Assert.Null(oKept.GetType().GetField("m_oFingerImportForm", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(oKept))
+                             End Sub)
+    End Sub
+
+    <Fact>
     Public Sub KeepAliveIsDroppedForDAP()
         WithHardware("DAP", Sub()
                                 Dim oImportUI = ImportUI(MUGPDAImportType.MUGPDAImportType_Finger, True)

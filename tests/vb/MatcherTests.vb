@@ -37,8 +37,9 @@ Public Class MatcherTests
         Return New clsMUGPDAFPMatcher
     End Function
 
-    ' A synthetic 256x320 8-bit grey print: whorl ridges round a core, or an arch.
-    Private Function MakePrint(ByVal sName As String, ByVal bWhorl As Boolean) As String
+    ' A synthetic 256x320 8-bit grey print: whorl ridges round a core, or an arch; a bright one
+    ' has no pixel below 0x80.
+    Private Function MakePrint(ByVal sName As String, ByVal bWhorl As Boolean, Optional ByVal bBright As Boolean = False) As String
         Const W As Integer = 256, H As Integer = 320
         Dim ab(1077 + W * H) As Byte
         Dim aiHeader() As Integer = {ab.Length, 0, 1078, 40, W, H, &H80001, 0, W * H, 2835, 2835, 256, 0}
@@ -54,7 +55,7 @@ Public Class MatcherTests
                 Dim dx As Double = x - W / 2, dy As Double = y - H * 0.45
                 Dim ex As Double = dx / (W * 0.44), ey As Double = (y - H * 0.55) / (H * 0.47)
                 Dim dPhase As Double = If(bWhorl, Math.Sqrt(dx * dx + 1.44 * dy * dy), y + 40 * Math.Exp(-dx * dx / 8192)) / 8.5
-                ab(1078 + (H - 1 - y) * W + x) = CByte(If(ex * ex + ey * ey > 1, 215, 120 + 95 * Math.Cos(2 * Math.PI * dPhase)))
+                ab(1078 + (H - 1 - y) * W + x) = CByte(If(ex * ex + ey * ey > 1, 215, 120 + 95 * Math.Cos(2 * Math.PI * dPhase)) \ If(bBright, 2, 1) + If(bBright, 128, 0))
             Next
         Next
         Dim sFile As String = Path.Combine(m_sDir, sName)
@@ -77,6 +78,12 @@ Public Class MatcherTests
         Assert.True(bMatch)
         Assert.Equal(0, oMatcher.VerifyFingerFromFile(Path.Combine(m_sDir, "arch.bmp"), bMatch))
         Assert.False(bMatch)
+        ' Bright prints: their bytes reach the matcher unchanged.
+        Assert.Equal(0, oMatcher.EnrollFingerFromFile(MakePrint("bright.bmp", True, True)))
+        Assert.Equal(0, oMatcher.VerifyFingerFromFile(Path.Combine(m_sDir, "bright.bmp"), bMatch))
+        Assert.True(bMatch)
+        Assert.Equal(0, oMatcher.VerifyFingerFromFile(MakePrint("brightarch.bmp", False, True), bMatch))
+        Assert.False(bMatch)
     End Sub
 
     <Theory, InlineData("Crossmatch"), InlineData("DWPFP")>
@@ -93,6 +100,12 @@ Public Class MatcherTests
         Assert.True(bMatch)
         Assert.Equal(0, oMatcher.VerifyTemplatesFromFiles(Path.Combine(m_sDir, "a.tpl"), Path.Combine(m_sDir, "b.tpl"), bMatch))
         Assert.False(bMatch)
+        ' The enrolled print (a) stays enrolled through comparisons of others, a failed one too.
+        For Each sSecond As String In {"b.tpl", "none.tpl"}
+            oMatcher.VerifyTemplatesFromFiles(Path.Combine(m_sDir, "b.tpl"), Path.Combine(m_sDir, sSecond), bMatch)
+            Assert.Equal(0, oMatcher.VerifyFingerFromFile(Path.Combine(m_sDir, "a.bmp"), bMatch))
+            Assert.True(bMatch)
+        Next
     End Sub
 
     ' The same print scores 100: a threshold of 100 matches, 101 does not.

@@ -45,6 +45,11 @@ Public Class ClassRetrieveConfigNumber
         ' Keeps the text between the field's opening tag and the next "<", so <Field
         ' Name="HardwareVersion">ABC</Field> gives ABC.
         Dim iPos As Integer = strTemp.IndexOf("HardwareVersion"">", 0, strTemp.Length)
+        ' A reply without that field gives no value.
+        If iPos < 0 Then
+            _ConfigNumber = ""
+            Exit Sub
+        End If
         strTemp = strTemp.Substring(iPos, strTemp.Length - iPos)
         iPos = strTemp.IndexOf(">", 0, strTemp.Length)
         strTemp = strTemp.Substring(iPos + 1, strTemp.Length - iPos - 1)

@@ -173,7 +173,7 @@ namespace GarleTix
 						}
 					}
 					iTimeOut--;
-					if (iTimeOut < 1)
+					if ((iTimeOut < 1) && (!bFinished))
 					{
 						m_sLastError = "Timeout waiting for peripheral device to power on.";
 						return 1;

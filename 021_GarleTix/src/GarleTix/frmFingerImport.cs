@@ -234,6 +234,7 @@ namespace GarleTix
 
         private void frmFingerImport_Closed(object sender, System.EventArgs e)
         {
+            if (pbImage.Image != null) pbImage.Image.Dispose();
             pbImage.Image = null; pbImage.Refresh();
         }
 
@@ -606,6 +607,8 @@ namespace GarleTix
                             {
                                 this.SetLastScannerError(iResult);
                                 m_sLastError = "Error (fnInit): " + iResult.ToString() + " - " + m_sLastError;
+                                m_oPower.DoPowerOff();
+                                m_oPower = null;
                                 return ((int)iResult);
                             }
                         }
@@ -991,6 +994,7 @@ namespace GarleTix
                     m_bLive = true;
                     btnCancel.Enabled = true;
                     btnAction.Enabled = true;
+                    if (pbImage.Image != null) pbImage.Image.Dispose();
                     pbImage.Image = null;
                     pbImage.Refresh();
                     TimerLive.Interval = 100;
@@ -1337,6 +1341,7 @@ namespace GarleTix
             }
             catch (Exception ex)
             {
+                m_oJalmeLio.HideStatus();
                 m_sLastError = "frmFingerImport.SaveFingerprint (" + sStep + "): " + ex.Message;
                 return (1);
             }

@@ -943,8 +943,10 @@ namespace GarleTix
 		{
 			// m_oBMP always holds the last grabbed frame. WriteCameraImageToFile converts that
 			// frame, so the saved print is whatever was grabbed last before live mode stopped.
+			Bitmap oLastBMP = m_oBMP;
 			m_oBMP = m_oBSCR.GrabFingerprintBitmap();
 			pbImage.Image = m_oBMP;
+			if (oLastBMP != null) oLastBMP.Dispose();
 		}
 
 		private void PaintNoFinger(PaintEventArgs e)
@@ -956,6 +958,8 @@ namespace GarleTix
 			float y = 50f;
 			e.Graphics.Clear(Color.LightGray);
 			e.Graphics.DrawString(No_Finger_String, font, brush, x, y);
+			font.Dispose();
+			brush.Dispose();
 		}
 
 		private void pbImage_Paint (object sender, PaintEventArgs e)
@@ -1297,6 +1301,7 @@ namespace GarleTix
 					// During live preview only Freeze and Cancel are usable.
 					btnCancel.Enabled = true;
 					btnAction.Enabled = true;
+					if (pbImage.Image != null) pbImage.Image.Dispose();
 					pbImage.Image = null;
 					pbImage.Refresh();
 
