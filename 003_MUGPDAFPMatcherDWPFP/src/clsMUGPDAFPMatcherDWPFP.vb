@@ -76,6 +76,10 @@ Public Class clsMUGPDAFPMatcherDWPFP
         ' template buffer and stays 0 until this call fills it.
         iReturn = fnGetMaxTemplateSize(m_iMaxTemplateSize)
         MsgBox("m_iMaxTemplateSize = " & m_iMaxTemplateSize.ToString())
+        If iReturn <> 0 Then
+            m_sLastError = "Error on GetMaxTemplateSize (" & iReturn.ToString() & ")."
+            Return lReturn
+        End If
 
         ' Returning here keeps the normal path from falling into ErrHand; every method uses this
         ' pattern.
