@@ -1,6 +1,6 @@
 ''' <summary>
-''' Examples of the MC75 finger capture (021 GarleTix: clsGarleTix through the import interface,
-''' and the second screen frmFingerImportNew) and the quality check (008), with device/finger.bmp
+''' Examples of the MC75 finger capture (GarleTix: clsGarleTix through the import interface,
+''' and the second screen frmFingerImportNew) and the quality check (MUGPDAFPQualityCheck), with device/finger.bmp
 ''' on the platen.
 ''' </summary>
 Module FingerMC75

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Examples of the mugshot capture (004 DorleTec, through the import interface), the image
+''' Examples of the mugshot capture (DorleTec, through the import interface), the image
 ''' conversion (MUGPDAImageConvert) and the Huffman compression (MUGPDAHuffman).
 ''' </summary>
 Module Images

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Example of the capture dispatcher (013 clsImportUI): the capture plug-in of the Hardware in
+''' Example of the capture dispatcher (MUGPDAImportUI's clsImportUI): the capture plug-in of the Hardware in
 ''' MUGPDAWkst.ini, for an image or a finger.
 ''' </summary>
 Module ImportUI

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Examples of the logon dialogs (002 DorvaVia) against the remote-server stand-in. Nobody types
+''' Examples of the logon dialogs (DorvaVia) against the remote-server stand-in. Nobody types
 ''' under Xvfb, so a timer fills the dialog as a person would and presses OK.
 ''' </summary>
 Module Logon

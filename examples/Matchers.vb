@@ -1,5 +1,5 @@
 ''' <summary>
-''' Example of the fingerprint matcher facade (018), which uses the matcher that MUGPDAWkst.ini
+''' Example of the fingerprint matcher facade (MUGPDAFPMatcher), which uses the matcher that MUGPDAWkst.ini
 ''' names (FPMatcher).
 ''' </summary>
 Module Matchers

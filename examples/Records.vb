@@ -1,5 +1,5 @@
 ''' <summary>
-''' Examples of record access (006 DranoBex) and the record image viewer (007 MelnoNia), against the
+''' Examples of record access (DranoBex) and the record image viewer (MelnoNia), against the
 ''' remote-server stand-in (bash run.sh MUGRemoteServer) at its default URL or the one given.
 ''' </summary>
 Module Records

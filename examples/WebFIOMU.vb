@@ -1,5 +1,5 @@
 ''' <summary>
-''' Examples of the server file clients: 028 WebFIO and 029 WebMU, against the remote-server
+''' Examples of the server file clients: MUGPDAWebFIO and MUGPDAWebMU, against the remote-server
 ''' stand-in at its default URL.
 ''' </summary>
 Module WebFIOMU

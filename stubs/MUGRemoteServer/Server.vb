@@ -1,4 +1,4 @@
-' Stand-in for the suite's remote server (the web service behind 005's MUGRemoteService proxy),
+' Stand-in for the suite's remote server (the web service behind MUGPDACommXML's MUGRemoteService proxy),
 ' which cannot be had. Answers TestConnection and HandleRequest as SOAP 1.1 document/literal on the
 ' loopback URL given on the command line (default DEFAULT_URL). Its database is SQLite in memory,
 ' fresh at each start: every sql/*.sql runs in name order (schema, seed); a stored procedure is

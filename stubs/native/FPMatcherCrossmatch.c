@@ -1,4 +1,4 @@
-/* Stand-in for the Crossmatch matcher library (FPMatcherCrossmatch.dll) that 001 declares:
+/* Stand-in for the Crossmatch matcher library (FPMatcherCrossmatch.dll) that MUGPDAFPMatcherCrossmatch declares:
    templates are the ridge orientation field of the BMP image (FPTemplate.h). Strings are ANSI
    char*; the template buffers hold 2048 bytes. */
 #include "FPTemplate.h"

@@ -1,4 +1,4 @@
-/* Stand-in for the DWPFP matcher library (FPMatcherDWPFP.dll) that 003 declares: templates are
+/* Stand-in for the DWPFP matcher library (FPMatcherDWPFP.dll) that MUGPDAFPMatcherDWPFP declares: templates are
    the ridge orientation field of the BMP image (FPTemplate.h); the matcher holds one reference
    template. Strings are ANSI char*, lengths VB Longs (64-bit); messages go to sErrorMsg. */
 #include "FPTemplate.h"
@@ -24,7 +24,7 @@ int fnGetMaxTemplateSize(int32_t *piMaxSize)
 /* 0 with the template; 1 no 8, 24 or 32-bit BMP; 2 the template does not fit the buffer. */
 int DWPFP_ExtractTemplateFromBMP(const char *sBmp, int64_t *plBmpLength, char *sFPTemplate, int64_t *plTemplateLength, char *sErrorMsg, int64_t *plMaxMsg)
 {
-    /* 003 passes the BMP file's bytes, one byte a character. */
+    /* MUGPDAFPMatcherDWPFP passes the BMP file's bytes, one byte a character. */
     long n = *plBmpLength > 0 ? (long)*plBmpLength : 0;
     unsigned char *px;
     int w, h, r;

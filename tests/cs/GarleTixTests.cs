@@ -8,7 +8,7 @@ using Xunit;
 
 namespace Tests
 {
-    /// <summary>MC75 finger capture (021): clsGarleTix over frmFingerImport, and frmFingerImportNew.</summary>
+    /// <summary>MC75 finger capture (GarleTix): clsGarleTix over frmFingerImport, and frmFingerImportNew.</summary>
     public class GarleTixTests : IDisposable
     {
         private const string URL = "http://127.0.0.1:18080/MUGRemoteServer/MUGRemoteService.asmx";

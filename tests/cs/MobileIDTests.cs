@@ -10,7 +10,7 @@ using Xunit;
 namespace Tests
 {
     /// <summary>
-    /// The program 011: start (update check, logon, device settings from the server) through
+    /// The program MobileID: start (update check, logon, device settings from the server) through
     /// frmMobileID's own private methods, with the server stand-in that test.sh starts.
     /// </summary>
     public class MobileIDTests : IDisposable

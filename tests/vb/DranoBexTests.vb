@@ -1,5 +1,5 @@
 ''' <summary>
-''' 006 DranoBex on the sample table Person (D_ID 2) of the server stand-in: Jane Roe (R_ID 2, two
+''' DranoBex on the sample table Person (D_ID 2) of the server stand-in: Jane Roe (R_ID 2, two
 ''' images, state 1) and John Doe (R_ID 3, no images) under Incident record 1.
 ''' </summary>
 Public Class DranoBexTests

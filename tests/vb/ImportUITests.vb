@@ -2,7 +2,7 @@ Imports MUGPDAImportUI.clsImportUI
 Imports MUGPDAImageType = MUGPDAIFImportUI.clsIFImportUI.MUGPDAImageType
 
 ''' <summary>
-''' clsImportUI (013) and the capture plug-ins it creates: DAP (012), DSVII (009), BEU, CN70, Mi3c.
+''' clsImportUI (MUGPDAImportUI) and the capture plug-ins it creates: DAP (MUGPDAFingerImportUIDAP), DSVII (MelneMex), BEU, CN70, Mi3c.
 ''' </summary>
 Public Class ImportUITests
 

@@ -1,7 +1,7 @@
 Imports MUGPDAFPMatcher
 
 ''' <summary>
-''' The matcher facade (018) with each plug-in it names in MUGPDAWkst.ini, which every test
+''' The matcher facade (MUGPDAFPMatcher) with each plug-in it names in MUGPDAWkst.ini, which every test
 ''' rewrites and Dispose restores.
 ''' </summary>
 Public Class MatcherTests

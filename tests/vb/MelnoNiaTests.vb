@@ -1,7 +1,7 @@
 Imports System.Drawing.Imaging
 
 ''' <summary>
-''' 007 MelnoNia's viewer on the sample table Person of the server stand-in: Jane Roe (R_ID 2) has
+''' MelnoNia's viewer on the sample table Person of the server stand-in: Jane Roe (R_ID 2) has
 ''' two seeded images, John Doe (R_ID 3) none; officer has the object rights on Person, clerk none.
 ''' Tests that change images work on records and images of their own.
 ''' </summary>

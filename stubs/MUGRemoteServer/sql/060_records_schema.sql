@@ -1,4 +1,4 @@
--- Record tables (006 DranoBex, 007 MelnoNia): table definitions, their fields and code lists,
+-- Record tables (DranoBex, MelnoNia): table definitions, their fields and code lists,
 -- every record's state, multi-select and image field instances, user rights and the action log.
 CREATE TABLE Databases (
     D_ID INTEGER PRIMARY KEY,
