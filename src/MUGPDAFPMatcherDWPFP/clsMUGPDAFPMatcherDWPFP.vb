@@ -45,22 +45,22 @@ Public Class clsMUGPDAFPMatcherDWPFP
 
     Public Sub New()
         Dim lReturn As Integer
-        Dim m_objclsConfig As New clsConfig
+        Dim oConfig As New clsConfig
 
         ' On failure the threshold stays 70 and score display stays off, because the rest of the
         ' constructor is skipped.
-        lReturn = m_objclsConfig.LoadConfiguration(m_sPath & "MUGPDAWkst.ini")
+        lReturn = oConfig.LoadConfiguration(m_sPath & "MUGPDAWkst.ini")
         If lReturn <> 0 Then
-            MsgBox("Error reading configuration.  Please check configuration." & vbNewLine & m_objclsConfig.LastError(), , "FPMatcherDWPFP")
+            MsgBox("Error reading configuration.  Please check configuration." & vbNewLine & oConfig.LastError(), , "FPMatcherDWPFP")
             Exit Sub
         End If
 
         ' An empty setting keeps the default threshold.
-        If m_objclsConfig.FPMatchThreshold <> "" Then
-            m_iMatchThreshold = CType(m_objclsConfig.FPMatchThreshold, Integer)
+        If oConfig.FPMatchThreshold <> "" Then
+            m_iMatchThreshold = CType(oConfig.FPMatchThreshold, Integer)
         End If
 
-        m_bDisplayScore = m_objclsConfig.FPDisplayScore
+        m_bDisplayScore = oConfig.FPDisplayScore
     End Sub
 
 
