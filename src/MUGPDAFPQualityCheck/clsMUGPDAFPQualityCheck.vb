@@ -64,7 +64,7 @@ Public Class clsMUGPDAFPQualityCheck
             sErrMsg = ""
             ' The bytes are copied one character each, up to the first zero byte that ends the
             ' message.
-            For i = 0 To (255)
+            For i = 0 To 255
                 If abyError(i) = 0 Then Exit For
                 sErrMsg = sErrMsg & ChrW(abyError(i))
             Next
