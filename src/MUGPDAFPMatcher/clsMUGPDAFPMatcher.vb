@@ -7,7 +7,7 @@ Public Class clsMUGPDAFPMatcher
     Implements clsIFFPMatcher
 
     ''' <summary>
-    ''' The configuration file is looked up beside this assembly. The trailing backslash lets a file
+    ''' The configuration file is looked up beside this assembly. The trailing separator lets a file
     ''' name be appended directly.
     ''' </summary>
     Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & System.IO.Path.DirectorySeparatorChar
