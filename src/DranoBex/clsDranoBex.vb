@@ -268,7 +268,7 @@ Public Class clsDranoBex
         Const sFunctionName As String = "Init"
 
         Dim lRowIndex As Long
-        Dim sValue As String
+        Dim sC_ID As String
         Dim sCode As String
         Dim sTag As String
         Dim sColumnName As String
@@ -499,15 +499,15 @@ Public Class clsDranoBex
                 End If
 
                 If lInsUpdProcPos_Index >= 0 Then
-                    Dim stmp As String
-                    stmp = clsCommDBXML.Data(lColIndex + lInsUpdProcPos_Index)
+                    Dim sInsUpdProcPos As String
+                    sInsUpdProcPos = clsCommDBXML.Data(lColIndex + lInsUpdProcPos_Index)
                     ' An empty position is taken as 0, meaning InsertAndUpdate does not send the
                     ' field; CLng on an empty string would raise. MaxLen and Required have no such
                     ' test, so an empty value in either ends Init through ProcError.
-                    If stmp = "" Then
+                    If sInsUpdProcPos = "" Then
                         lInsUpdProcPos = 0
                     Else
-                        lInsUpdProcPos = CLng(stmp)
+                        lInsUpdProcPos = CLng(sInsUpdProcPos)
                     End If
                 End If
                 ' The highest position seen becomes m_iMaxInsUpdPos, which InsertAndUpdate uses to
@@ -620,7 +620,7 @@ Public Class clsDranoBex
                 sCode = clsCommDBXML.Data(lColIndex + lCode_Index)
             End If
             If lC_ID_Index >= 0 Then
-                sValue = clsCommDBXML.Data(lColIndex + lC_ID_Index)
+                sC_ID = clsCommDBXML.Data(lColIndex + lC_ID_Index)
             End If
 
             ' The field and its value list are looked up only when the tag changes, so rows for
@@ -648,7 +648,7 @@ Public Class clsDranoBex
                 ' or a code is set.
                 clsValue = New clsValue
                 clsValue.Code = sCode
-                clsValue.C_ID = sValue
+                clsValue.C_ID = sC_ID
                 clsValue.Value = ""
                 clsValueList.AddNode(clsValue)
             End If
