@@ -1059,13 +1059,13 @@ ProcError:
 
         '  Now turn on the values whose codes are held for the FI_ID
 
-        Dim sC_ID As String
+        Dim sCode As String
         Dim clsCommParam As clsCommDBParam
         Dim clsCommDBXML As clsMUGPDACommXML
         Dim lReturn As Integer
         Dim ColCollection As Collection
         Dim lNumColumns As Long
-        Dim lC_ID_Index As Long
+        Dim lCode_Index As Long
 
         ColCollection = New Collection
 
@@ -1093,17 +1093,17 @@ ProcError:
         lNumColumns = UBound(clsCommDBXML.Columns)
 
         ' The Code column is required whenever rows come back.
-        lC_ID_Index = FindIndex(clsCommDBXML.Columns(), "Code")
-        If lC_ID_Index = 0 Then
+        lCode_Index = FindIndex(clsCommDBXML.Columns(), "Code")
+        If lCode_Index = 0 Then
             m_sLastError = "Cannot find code column in field code list"
             GoTo ProcError
         End If
-        lC_ID_Index = lC_ID_Index - 1
+        lCode_Index = lCode_Index - 1
 
         For lRowIndex = 0 To clsCommDBXML.NumRows - 1
             ' The row stride is the UBound of Columns, as in Init.
-            sC_ID = clsCommDBXML.Data(lRowIndex * lNumColumns + lC_ID_Index)
-            clsValue = ValueList.FindNode(sC_ID)
+            sCode = clsCommDBXML.Data(lRowIndex * lNumColumns + lCode_Index)
+            clsValue = ValueList.FindNode(sCode)
             ' Codes with no match in the loaded list are ignored. OriginalValue is set along with
             ' Value so the loaded codes count as unchanged.
             If clsValue Is Nothing Then
