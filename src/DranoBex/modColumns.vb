@@ -2,20 +2,20 @@ Imports RENSAFENRecord
 
 Friend Module modColumns
     Public Function FindIndex(ByRef Columns() As String, ByRef ColumnValue As String) As Integer
-        Dim Count As Integer
+        Dim FoundIndex As Integer
         Dim I As Integer
 
-        Count = 0
+        FoundIndex = 0
 
         For I = 0 To UBound(Columns)
             If Columns(I) = ColumnValue Then
                 ' 1-based so 0 means not found: index 2 gives 3.
-                Count = I + 1
+                FoundIndex = I + 1
                 ' First duplicate wins.
                 Exit For
             End If
         Next I
 
-        FindIndex = Count
+        FindIndex = FoundIndex
     End Function
 End Module
