@@ -307,7 +307,7 @@ Public Class clsDranoBex
         Dim lReturn As Integer
 
         ' Loads the database row, its fields and their code lists for D_ID. Every early exit keeps
-        ' this at 1, so reaching CompleteWithSuccess from an error branch still reports failure;
+        ' this at 1, so reaching ProcExit from an error branch still reports failure;
         ' only the explicit settings to 0 mean success. Runtime errors land in ProcError, with
         ' Err.Description as LastError.
         Init = 1
@@ -319,7 +319,7 @@ Public Class clsDranoBex
         ' added to m_oRecord are still there when it is called again.
         If m_bInited Then
             Init = 0
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ColCollection = New Collection
@@ -338,13 +338,13 @@ Public Class clsDranoBex
         End With
         If lReturn <> 0 Then
             m_sLastError = clsCommDBXML.LastError
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ' Exactly one database row is needed, and the values below are read from row 0 only.
         If clsCommDBXML.NumRows <> 1 Then '  this shouldn't happen
             m_sLastError = "Unable to find database"
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ' The code treats a FindIndex result of 0 as not found and any other result as a 1-based
@@ -353,7 +353,7 @@ Public Class clsDranoBex
         lColIndex = FindIndex(clsCommDBXML.Columns(), "TableName")
         If lColIndex = 0 Then
             m_sLastError = "Unable to find TableName in result set"
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
         lColIndex = lColIndex - 1
         m_sTableName = clsCommDBXML.Data(lColIndex)
@@ -411,7 +411,7 @@ Public Class clsDranoBex
         End With
         If lReturn <> 0 Then
             m_sLastError = clsCommDBXML.LastError
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ' A database with no fields still counts as inited. The code lists are not fetched in that
@@ -419,7 +419,7 @@ Public Class clsDranoBex
         If clsCommDBXML.NumRows <= 0 Then
             Init = 0
             m_bInited = True
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ' UBound of Columns is used both as the column count and as the row stride in Data, and
@@ -586,12 +586,12 @@ Public Class clsDranoBex
         End With
         If lReturn <> 0 Then
             m_sLastError = clsCommDBXML.LastError
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ' No code rows is not an error; the fields simply keep no value lists.
         If clsCommDBXML.NumRows <= 0 Then
-            GoTo CheckForMultiSelectList
+            GoTo InitDone
         End If
 
         lNumColumns = UBound(clsCommDBXML.Columns)
@@ -656,13 +656,13 @@ Public Class clsDranoBex
 
         Next
 
-CheckForMultiSelectList:
+InitDone:
 
         m_bInited = True
 
         Init = 0
 
-CompleteWithSuccess:
+ProcExit:
         Exit Function
 
 ProcError:
@@ -1115,7 +1115,7 @@ ProcError:
 CheckForMoreValues:
 
 
-CompleteWithSuccess:
+ProcExit:
         FillValueList = 0
 
 ProcError:
@@ -1269,13 +1269,13 @@ ProcError:
 
         If m_oRecord Is Nothing Then
             ClearRecord = 0
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         clsFieldList = m_oRecord.Head
         If clsFieldList Is Nothing Then
             ClearRecord = 0
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         clsNode = clsFieldList.Head
@@ -1298,7 +1298,7 @@ ProcError:
 
         ClearRecord = 0
 
-CompleteWithSuccess:
+ProcExit:
 ProcError:
     End Function
     Public Sub ClearCodes(ByRef Tag As String)
@@ -1338,7 +1338,7 @@ ProcError:
 
         If m_sPreFillProc = "" Then
             PreFill = 0
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ColCollection = New Collection
@@ -1367,15 +1367,15 @@ ProcError:
             .DBPassword = m_sDBPassword
             lReturn = .ExecuteProcedure(m_sPreFillProc, False, True, 7, ColCollection)
         End With
-        ' CompleteWithSuccess only exits, so the result stays 1 here.
+        ' ProcExit only exits, so the result stays 1 here.
         If lReturn <> 0 Then
             m_sLastError = clsCommDBXML.LastError
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         PreFill = 0
 
-CompleteWithSuccess:
+ProcExit:
         Exit Function
 
 ProcError:
@@ -1399,7 +1399,7 @@ ProcError:
 
         If m_sPostFillProc = "" Then
             PostFill = 0
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ColCollection = New Collection
@@ -1431,12 +1431,12 @@ ProcError:
         End With
         If lReturn <> 0 Then
             m_sLastError = clsCommDBXML.LastError
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         PostFill = 0
 
-CompleteWithSuccess:
+ProcExit:
         Exit Function
 
 ProcError:
@@ -1476,7 +1476,7 @@ ProcError:
 
         If m_sCheckRecProc = "" Then
             CheckRec = 0
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         ColCollection = New Collection
@@ -1515,7 +1515,7 @@ ProcError:
         End With
         If lReturn <> 0 Then
             m_sLastError = clsCommDBXML.LastError
-            GoTo CompleteWithSuccess
+            GoTo ProcExit
         End If
 
         sPos = "p1a"
@@ -1531,7 +1531,7 @@ ProcError:
         Message = clsCommParam.Value.ToString()
         CheckRec = 0
 
-CompleteWithSuccess:
+ProcExit:
         Exit Function
 
 ProcError:
@@ -1898,7 +1898,7 @@ ProcError:
                             FieldRequired = clsField.Prompt
                             RequiredNotFilled = 1
                             CheckRequiredFields = 0
-                            GoTo CompleteWithSuccess
+                            GoTo ProcExit
                         End If
                     Else
                         clsValueNode = clsValueList.Head
@@ -1907,7 +1907,7 @@ ProcError:
                                 FieldRequired = clsField.Prompt
                                 RequiredNotFilled = 1
                                 CheckRequiredFields = 0
-                                GoTo CompleteWithSuccess
+                                GoTo ProcExit
                             End If
                         ElseIf clsField.Coded = True Then
                             '  Find the one that's 'on'
@@ -1924,7 +1924,7 @@ ProcError:
                                     FieldRequired = clsField.Prompt
                                     RequiredNotFilled = 1
                                     CheckRequiredFields = 0
-                                    GoTo CompleteWithSuccess
+                                    GoTo ProcExit
                                 End If
                             End If
                         Else
@@ -1934,7 +1934,7 @@ ProcError:
                                     FieldRequired = clsField.Prompt
                                     RequiredNotFilled = 1
                                     CheckRequiredFields = 0
-                                    GoTo CompleteWithSuccess
+                                    GoTo ProcExit
                                 End If
                             End If
                         End If
@@ -1945,7 +1945,7 @@ ProcError:
         End If
         CheckRequiredFields = 0
 
-CompleteWithSuccess:
+ProcExit:
 ProcError:
     End Function
 
