@@ -71,7 +71,7 @@ Public Class frmChooseImageField
     End Sub
 
     Private Function DisplayInit() As Integer
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         Dim iRetval As Integer
 
@@ -94,7 +94,7 @@ Public Class frmChooseImageField
         DisplayInit = 0
         Exit Function
 
-Error_Renamed:
+ErrorHandler:
         m_sLastError = "frmChooseImageField.DisplayInit: " & System.Convert.ToString(Err.Number) & " - " & Err.Description
         Exit Function
     End Function
@@ -119,7 +119,7 @@ Error_Renamed:
     End Sub
 
     Private Function FillImageFieldList() As Integer
-        On Error GoTo Error_Renamed
+        On Error GoTo ErrorHandler
 
         Dim ctlMe As Windows.Forms.ListBox
         Dim i As Long
@@ -146,7 +146,7 @@ Error_Renamed:
         FillImageFieldList = 0
         Exit Function
 
-Error_Renamed:
+ErrorHandler:
         m_sLastError = "frmChooseImageField.FillImageFieldList: " & System.Convert.ToString(Err.Number) & " - " & Err.Description
     End Function
 
