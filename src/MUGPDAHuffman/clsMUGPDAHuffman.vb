@@ -4,7 +4,7 @@ Option Explicit On
 ''' Huffman compression of a whole file's bytes. The compressed file holds "MHUF", the original
 ''' length (Int64), the code length of each of the 256 byte values, then the codes, most
 ''' significant bit first. Codes are canonical, so the lengths are all decoding needs. Each
-''' function returns 0 on success and 1 (SUB_NAME) on failure, with the message in LastError.
+''' function returns 0 on success and FAILURE (1) on failure, with the message in LastError.
 ''' </summary>
 Public Class clsMUGPDAHuffman
 
@@ -17,11 +17,11 @@ Public Class clsMUGPDAHuffman
 
     Public Function EncodeFile(ByVal sIn As String, ByVal sOut As String) As Integer
         On Error GoTo ErrorHandler
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
 
         If System.IO.File.Exists(sIn) = False Then
             m_sLastError = "clsMUGPDAHuffman.EncodeFile: file not found: " & sIn
-            Return SUB_NAME
+            Return FAILURE
         End If
         Dim bData() As Byte = System.IO.File.ReadAllBytes(sIn)
 
@@ -57,21 +57,21 @@ Public Class clsMUGPDAHuffman
 
 ErrorHandler:
         m_sLastError = "clsMUGPDAHuffman.EncodeFile: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
     Public Function DecodeFile(ByVal sIn As String, ByVal sOut As String) As Integer
         On Error GoTo ErrorHandler
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
 
         If System.IO.File.Exists(sIn) = False Then
             m_sLastError = "clsMUGPDAHuffman.DecodeFile: file not found: " & sIn
-            Return SUB_NAME
+            Return FAILURE
         End If
         Dim bFile() As Byte = System.IO.File.ReadAllBytes(sIn)
         If bFile.Length < 268 OrElse System.Text.Encoding.ASCII.GetString(bFile, 0, 4) <> MAGIC Then
             m_sLastError = "clsMUGPDAHuffman.DecodeFile: not a compressed file: " & sIn
-            Return SUB_NAME
+            Return FAILURE
         End If
         Dim lLength As Long = BitConverter.ToInt64(bFile, 4)
         Dim bLen(255) As Byte
@@ -97,7 +97,7 @@ ErrorHandler:
             Do
                 If lPos >= bFile.Length * 8L OrElse iLen > 255 Then
                     m_sLastError = "clsMUGPDAHuffman.DecodeFile: compressed data is cut short: " & sIn
-                    Return SUB_NAME
+                    Return FAILURE
                 End If
                 lCode = lCode Or ((bFile(CInt(lPos >> 3)) >> CInt(7 - (lPos And 7))) And 1)
                 lPos += 1
@@ -115,7 +115,7 @@ ErrorHandler:
 
 ErrorHandler:
         m_sLastError = "clsMUGPDAHuffman.DecodeFile: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
     ''' <summary>
