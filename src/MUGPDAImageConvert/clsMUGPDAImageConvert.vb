@@ -2,7 +2,7 @@ Option Explicit On
 
 ''' <summary>
 ''' Converts a captured image file between the import types (BMP, JPEG, WSQ). Each function returns
-''' 0 on success and 1 (SUB_NAME) on failure, with the message in LastError.
+''' 0 on success and FAILURE (1) on failure, with the message in LastError.
 ''' </summary>
 Public Class clsMUGPDAImageConvert
 
@@ -37,13 +37,13 @@ Public Class clsMUGPDAImageConvert
         ByVal eTo As clsIFImportUI.MUGPDAImageType, ByVal iParam1 As Integer, ByVal iParam2 As Integer, _
         ByVal iParam3 As Integer, ByVal iParam4 As Integer, ByRef dValue As Double) As Integer
         On Error GoTo ErrorHandler
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
         Dim oBitmap As System.Drawing.Bitmap
 
         Dim sFromExt As String = GetImageTypeFileExtension(eFrom)
-        If sFromExt = "" Then Return SUB_NAME
+        If sFromExt = "" Then Return FAILURE
         Dim sToExt As String = GetImageTypeFileExtension(eTo)
-        If sToExt = "" Then Return SUB_NAME
+        If sToExt = "" Then Return FAILURE
 
         Dim sBase As String = sFile
         If sBase.EndsWith("." & sFromExt, StringComparison.OrdinalIgnoreCase) Then
@@ -54,7 +54,7 @@ Public Class clsMUGPDAImageConvert
 
         If System.IO.File.Exists(sSource) = False Then
             m_sLastError = "clsMUGPDAImageConvert.ConvertImage: source file not found: " & sSource
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         'same type: the source is the result
@@ -76,7 +76,7 @@ Public Class clsMUGPDAImageConvert
 ErrorHandler:
         If oBitmap Is Nothing = False Then oBitmap.Dispose()
         m_sLastError = "clsMUGPDAImageConvert.ConvertImage: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
 End Class
