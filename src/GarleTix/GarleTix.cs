@@ -66,7 +66,7 @@ namespace GarleTix
 					return iRC;
 				}
 
-				iRC = ActivatePeripheral((byte)BSCR7000.MessageValues.BSCR7000.ActivatePeripheral.UPEKNoCypress);
+				iRC = ActivatePeripheral(BSCR7000.MessageValues.BSCR7000.ActivatePeripheral.UPEKNoCypress);
 				if (iRC != 0)
 				{
 					return iRC;
@@ -224,7 +224,7 @@ namespace GarleTix
 				if (m_oMDPSerialPort != null)
 				{
 					sLine = "set";
-					ui8Buffer[0] = (byte)BSCR7000.MessageIDs.BSCR7000.ActivatePeripheral;
+					ui8Buffer[0] = BSCR7000.MessageIDs.BSCR7000.ActivatePeripheral;
 					ui8Buffer[1] = ui8Periph;
 					ui8Buffer[2] = 0;
 					sLine = "send";

@@ -281,7 +281,7 @@ namespace GarleTix
             }
             // After a successful init the live preview starts at once, as if Capture had been
             // pressed.
-            btnAction_Click((object)sender, e);
+            btnAction_Click(sender, e);
         }
 
         /// <summary>
@@ -473,7 +473,7 @@ namespace GarleTix
 
                 // Leaves room under the finger label for two more label heights, used by status
                 // and score.
-                txtFinger.Top = (int)((int)(lTotalHeight - (Height - lTotalHeight)) - txtFinger.Height - 4 - txtFinger.Height*2);
+                txtFinger.Top = (int)(lTotalHeight - (Height - lTotalHeight)) - txtFinger.Height - 4 - txtFinger.Height*2;
 
                 pbImage.Top = btnAction.Top;
                 pbImage.Left = btnAction.Left + btnAction.Width + 8;
@@ -601,7 +601,7 @@ namespace GarleTix
                             if ((!m_bDoCalibrate) && (iResult == -177))
                             {
                                 m_bDoCalibrate = true;
-                                return ((int)iResult);
+                                return (iResult);
                             }
                             if (iResult != 0)
                             {
@@ -609,7 +609,7 @@ namespace GarleTix
                                 m_sLastError = "Error (fnInit): " + iResult.ToString() + " - " + m_sLastError;
                                 m_oPower.DoPowerOff();
                                 m_oPower = null;
-                                return ((int)iResult);
+                                return (iResult);
                             }
                         }
                     }
