@@ -208,26 +208,26 @@ namespace GarleTix
 			return 0;
 		}
 		/// <summary>
-		/// Sends a three-byte payload: message ID, peripheral value, then a zero byte. sLine
+		/// Sends a three-byte payload: message ID, peripheral value, then a zero byte. sStep
 		/// records how far the code got, so the error text names the failing step.
 		/// </summary>
 		private int ActivatePeripheral(byte ui8Periph)
 		{
 			byte[] ui8Buffer = new byte[3];
-			string sLine     = "begin";
+			string sStep     = "begin";
 
 			try
 			{
-				sLine = "ifn";
+				sStep = "ifn";
 				// The send needs ConnectNewCOM to have run successfully; otherwise this fails with
 				// code 1.
 				if (m_oMDPSerialPort != null)
 				{
-					sLine = "set";
+					sStep = "set";
 					ui8Buffer[0] = BSCR7000.MessageIDs.BSCR7000.ActivatePeripheral;
 					ui8Buffer[1] = ui8Periph;
 					ui8Buffer[2] = 0;
-					sLine = "send";
+					sStep = "send";
 					m_oMDPSerialPort.Send(new MDPMessage( BSCR7000.MDPPorts.BSCR7000, ui8Buffer ));
 				}
 				else
@@ -239,7 +239,7 @@ namespace GarleTix
 			catch (Exception oEx)
 			{
 				m_sLastError = "frmFingerImport.ActivatePeripheral: Error while activating the camera device." +
-						"\n\n - " + oEx.Message + "\n\n" + sLine;
+						"\n\n - " + oEx.Message + "\n\n" + sStep;
 				return 1;
 			}
 

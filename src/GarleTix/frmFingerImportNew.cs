@@ -984,7 +984,7 @@ namespace GarleTix
 		}
 		private int DeInitCamera()
 		{
-			string sBad = "begin";
+			string sStep = "begin";
 
 			try
 			{
@@ -999,7 +999,7 @@ namespace GarleTix
 			}
 			catch(Exception oE)
 			{
-				m_sLastError = "frmFingerImportNew.DeInitCamera: Error while deinitializing the camera - please reboot if the problem persists.\n\n - " + oE.Message + "\n\n" + sBad;
+				m_sLastError = "frmFingerImportNew.DeInitCamera: Error while deinitializing the camera - please reboot if the problem persists.\n\n - " + oE.Message + "\n\n" + sStep;
 				return 1;
 			}
 
@@ -1393,7 +1393,7 @@ namespace GarleTix
 		private int SaveFingerprint()
 		{
 			clsMUGPDAImageConvert oMUGPDAImageConvert = new clsMUGPDAImageConvert();
-			string sImageTypeExtension, sBadCode = "begin";
+			string sImageTypeExtension, sStep = "begin";
 			FileStream oFileStream;
 			byte[] oByteArray;
 			clsMUGPDACommXML oMUGPDACommXML;
@@ -1412,7 +1412,7 @@ namespace GarleTix
 
 				//Delete old fingerprint image file.
 				sImageTypeExtension = oMUGPDAImageConvert.GetImageTypeFileExtension(m_eImageType);
-				sBadCode = "extension check";
+				sStep = "extension check";
 				if(sImageTypeExtension.ToUpper() != "BMP") //Don't delete the bmp file 'cause we need it to convert the WSQ.
 				{
 					// Deleting the old output first makes the existence check after ConvertImage
@@ -1424,7 +1424,7 @@ namespace GarleTix
 				}
 				m_oJalmeLio.DisplayStatus(this.Text, "Saving Image");
 				//Write BSCR data to the temporary BMP file.
-				sBadCode = "write to file";
+				sStep = "write to file";
 				iResult = WriteCameraImageToFile();
 				if (iResult != 0)
 				{
@@ -1434,7 +1434,7 @@ namespace GarleTix
 
 				m_oJalmeLio.DisplayStatus(this.Text, "Processing Image");
 				//Convert from BMP in order to get current image type.
-				sBadCode = "convert";
+				sStep = "convert";
 				// The conversion reads MUGPDAFinger.bmp and is expected to write
 				// MUGPDAFinger.<ext> beside it.
 				iResult = oMUGPDAImageConvert.ConvertImage((m_sFileName + ".bmp"), clsIFImportUI.MUGPDAImageType.MUGPDAImageType_BMP, m_eImageType, 0, 0, 0, 0, ref fImageWidthMillimeters);
@@ -1455,7 +1455,7 @@ namespace GarleTix
 				if (m_bCompress)
 				{
 					m_oJalmeLio.DisplayStatus(this.Text, "Compressing Image");
-					sBadCode = "cmp";
+					sStep = "cmp";
 					// The compressed copy is named MUGPDAFinger.<ext>.cmp, and that is the file
 					// sent when m_bCompress is set.
 					iResult = oMUGPDAHuffman.EncodeFile(m_sFileName + "." + sImageTypeExtension, m_sFileName + "." + sImageTypeExtension + ".cmp");
@@ -1481,11 +1481,11 @@ namespace GarleTix
 				{
 					oFileStream = new FileStream(m_sFileName + "." + sImageTypeExtension, FileMode.Open, FileAccess.Read);
 				}
-				sBadCode = "new byte";
+				sStep = "new byte";
 				oByteArray = new byte[oFileStream.Length];
-				sBadCode = "read";
+				sStep = "read";
 				oFileStream.Read(oByteArray, 0, (int)oFileStream.Length);
-				sBadCode = "close";
+				sStep = "close";
 				oFileStream.Close();
 
 
@@ -1526,15 +1526,15 @@ namespace GarleTix
 			}
 			catch (Exception oE)
 			{
-				// sBadCode names the last step reached, so the error message shows where it
+				// sStep names the last step reached, so the error message shows where it
 				// failed.
-				m_sLastError = "frmFingerImportNew.SaveFingerprint (" + sBadCode + "): " + oE.Message;
+				m_sLastError = "frmFingerImportNew.SaveFingerprint (" + sStep + "): " + oE.Message;
 				return (1);
 			}
 		}
 		private int WriteCameraImageToFile()
 		{
-			string sBad = "begin";
+			string sStep = "begin";
 			int iResult = 0;
 
 			try
@@ -1552,11 +1552,11 @@ namespace GarleTix
 					File.Delete(m_sSymbolFingerFileName);
 				}
 				//convert the image bytes into a byte array
-				sBad = "to byte[]";
+				sStep = "to byte[]";
 				// This is a 24 bpp copy of m_oBMP, so the bitmap must hold a grabbed frame by now.
 				byte[] bits = this.BmpToBytes_Unsafe(m_oBMP);
 
-				sBad = "c call";
+				sStep = "c call";
 				// The native call receives the 24-bit pixel bytes and the width and height by
 				// reference, so it may update m_iImageWidth and m_iImageHeight. On success the
 				// code after it expects SymbolFinger.bmp to exist, because File.Move renames that
@@ -1569,19 +1569,19 @@ namespace GarleTix
 					return iResult;
 				}
 
-				sBad = "move file";
+				sStep = "move file";
 				File.Move(m_sSymbolFingerFileName, m_sFileName + ".bmp");
 				pbImage.Image = new Bitmap(m_sFileName + ".bmp");
 				return 0;
 			}
 			catch (OutOfMemoryException oE)
 			{
-				m_sLastError = "frmFingerImportNew.WriteCameraImageToFile " + sBad + ": Out of memory - " + oE.Message;
+				m_sLastError = "frmFingerImportNew.WriteCameraImageToFile " + sStep + ": Out of memory - " + oE.Message;
 				return 1;
 			}
 			catch (Exception oE) 
 			{
-				m_sLastError = "frmFingerImportNew.WriteCameraImageToFile " + sBad + ": " + oE.Message;
+				m_sLastError = "frmFingerImportNew.WriteCameraImageToFile " + sStep + ": " + oE.Message;
 				return 1;
 			}
 		}
