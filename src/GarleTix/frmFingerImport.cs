@@ -1628,7 +1628,7 @@ namespace GarleTix
         private void txtFinger_Click(object sender, System.EventArgs e)
         {
             clsMUGPDAFingerSelect oRENSAFENFingerSelect = new clsMUGPDAFingerSelect();
-            bool iResult = false;
+            bool bOK = false;
 
             // A pending OK/key flag consumes this click without opening the selector.
             if (m_bOKClicked)
@@ -1648,8 +1648,8 @@ namespace GarleTix
             oRENSAFENFingerSelect.LimitFingers = this.m_bLimitFingers;
             oRENSAFENFingerSelect.LimitedFingers = this.m_sLimitedFingers;
             oRENSAFENFingerSelect.NumLimitedFingers = this.m_iNumLimitedFingers;
-            iResult = oRENSAFENFingerSelect.Display();
-            if (iResult == false)
+            bOK = oRENSAFENFingerSelect.Display();
+            if (bOK == false)
             {
                 this.TimerLive.Enabled = this.m_bLive;
                 return;
