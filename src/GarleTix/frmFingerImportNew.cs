@@ -1690,18 +1690,18 @@ namespace GarleTix
 
 			IntPtr bits;
 			// With a null hdc and DIB_RGB_COLORS, the section's colours come from bmi.cols.
-			IntPtr hdcDest = CreateDIBSection(System.IntPtr.Zero, ref bmi, DIB_RGB_COLORS, out bits, System.IntPtr.Zero, 0);
+			IntPtr hbmDest = CreateDIBSection(System.IntPtr.Zero, ref bmi, DIB_RGB_COLORS, out bits, System.IntPtr.Zero, 0);
 
 			// copy the source HBITMAP into the DIB section
 			IntPtr dcScreen=GetDC(System.IntPtr.Zero);
 			IntPtr hdcSrc=CreateCompatibleDC(dcScreen);
 			SelectObject(hdcSrc,hbm);
 			IntPtr hdcDst=CreateCompatibleDC(dcScreen);
-			SelectObject(hdcDst,hdcDest);
+			SelectObject(hdcDst,hbmDest);
 			BitBlt(hdcDst,0,0,w,h,hdcSrc,0,0,SRCCOPY);
 
 			// wrap a Bitmap object around the converted hbitmap
-			Bitmap target = System.Drawing.Image.FromHbitmap(hdcDest);
+			Bitmap target = System.Drawing.Image.FromHbitmap(hbmDest);
 
 			// clean up the GDI objects
 			DeleteDC(hdcSrc);
@@ -1711,7 +1711,7 @@ namespace GarleTix
 			DeleteDC(hdcDst);
 			ReleaseDC(System.IntPtr.Zero, dcScreen);
 			DeleteObject(hbm);
-			DeleteObject(hdcDest);
+			DeleteObject(hbmDest);
 
 			return target;
 		}
