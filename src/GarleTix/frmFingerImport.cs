@@ -38,7 +38,7 @@ namespace GarleTix
         private const string m_sFPConfigFileName = "FPConfig.cfg";
 
         /// <summary>
-        /// Folder of the running assembly with a trailing backslash; the config and image files are
+        /// Folder of the running assembly with a trailing separator; the config and image files are
         /// built from it.
         /// </summary>
         private string m_sPath = System.IO.Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) + System.IO.Path.DirectorySeparatorChar;
