@@ -13,7 +13,7 @@ namespace MobileID
     {
         private int ReadServerSettingsDeviceSpecific()
         {
-            int functionReturnValue = 0;
+            int iReturn = 0;
             Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
             string sTempFile = string.Concat(m_sPath, m_sSettingsFileName, "_", m_sDeviceId, ".temp");
 
@@ -26,15 +26,15 @@ namespace MobileID
                 LordaRel.clsConfigData oConfigData;
                 MUGPDAWebFIO.clsMUGPDAWebFIO oFio;
 
-                functionReturnValue = 1;
+                iReturn = 1;
                 oFio = new MUGPDAWebFIO.clsMUGPDAWebFIO();
                 bFileExists = false;
                 oConfigData = new LordaRel.clsConfigData();
 
                 if (m_bTraining || Operators.CompareString(m_sFIOURL, "", false) == 0 || Operators.CompareString(m_sFIOServerCfgFileName, "", false) == 0)
                 {
-                    functionReturnValue = 0;
-                    return functionReturnValue;
+                    iReturn = 0;
+                    return iReturn;
                 }
                 
                 oFio.URL = m_sFIOURL;
@@ -43,26 +43,26 @@ namespace MobileID
                 if (I != 0)
                 {
                     m_sLastError = oFio.LastError();
-                    return functionReturnValue;
+                    return iReturn;
                 }
 
                 if (!bFileExists)
                 {
-                    functionReturnValue = 0;
-                    return functionReturnValue;
+                    iReturn = 0;
+                    return iReturn;
                 }
 
                 I = oFio.ReadFile(true, string.Concat(m_sFIOServerCfgFileName, ".", m_sDeviceId), ref baBuffer);
                 if (I != 0)
                 {
                     m_sLastError = oFio.LastError();
-                    return functionReturnValue;
+                    return iReturn;
                 }
 
                 I = WriteFile(sTempFile, ref baBuffer);
                 if (I != 0)
                 {
-                    return functionReturnValue;
+                    return iReturn;
                 }
 
                 I = oConfigData.LoadDataFromFileLl(sTempFile);
@@ -70,7 +70,7 @@ namespace MobileID
                 {
                     m_sLastError = string.Concat("Error reading settings file: ", oConfigData.GetConfigLastError());
                     System.IO.File.Delete(sTempFile);
-                    return functionReturnValue;
+                    return iReturn;
                 }
 
                 string sKey; 
@@ -324,7 +324,7 @@ namespace MobileID
 
                 System.IO.File.Delete(sTempFile);
 
-                functionReturnValue = 0;
+                iReturn = 0;
             }
             catch (System.Exception excep)
             {
@@ -334,12 +334,12 @@ namespace MobileID
                 System.IO.File.Delete(sTempFile);
             }
 
-            return functionReturnValue;
+            return iReturn;
         }
 
         private int CheckForMobileUpdates(ref bool bExitApp)
         {
-            int functionReturnValue = 1;
+            int iReturn = 1;
             Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 
             try
@@ -357,14 +357,14 @@ namespace MobileID
 
                 if (Operators.CompareString(m_sMUURL, "", false) == 0)
                 {
-                    functionReturnValue = 0;
-                    return functionReturnValue;
+                    iReturn = 0;
+                    return iReturn;
                 }
 
                 if (!IsURLAvailable(m_sMUURL))
                 {
-                    functionReturnValue = 0;
-                    return functionReturnValue;
+                    iReturn = 0;
+                    return iReturn;
                 }
 
                 oMU.URL = m_sMUURL;
@@ -373,20 +373,20 @@ namespace MobileID
                 if (I != 0)
                 {
                     m_sLastError = oMU.LastError();
-                    return functionReturnValue;
+                    return iReturn;
                 }
 
                 if (iNumFilesUpdated == 0)
                 {
-                    functionReturnValue = 0;
-                    return functionReturnValue;
+                    iReturn = 0;
+                    return iReturn;
                 }
 
                 iAnswer = Interaction.MsgBox(string.Concat("There are updates available at the server.  Would you like to update your ", m_oDevice.GetHardware(), " device now?"), Microsoft.VisualBasic.MsgBoxStyle.YesNo, "Updates Available");
                 if (iAnswer != MsgBoxResult.Yes)
                 {
-                    functionReturnValue = 0;
-                    return functionReturnValue;
+                    iReturn = 0;
+                    return iReturn;
                 }
 
                 m_oJalmeLio.DisplayStatus(this.Text, "Preparing for update");
@@ -395,7 +395,7 @@ namespace MobileID
                 if (I != 0)
                 {
                     m_sLastError = oMU.LastError();
-                    return functionReturnValue;
+                    return iReturn;
                 }
 
                 if (bInstallMUandExit)
@@ -406,8 +406,8 @@ namespace MobileID
                     if (iAnswer != MsgBoxResult.Ok)
                     {
                         Interaction.MsgBox("Updates cancelled.", Microsoft.VisualBasic.MsgBoxStyle.OkOnly, this.Text);
-                        functionReturnValue = 0;
-                        return functionReturnValue;
+                        iReturn = 0;
+                        return iReturn;
                     }
 
                     m_bUpdater = true;
@@ -416,7 +416,7 @@ namespace MobileID
                     Process.Start(sDestinationDir, "");
                 }
 
-                functionReturnValue = 0;
+                iReturn = 0;
 
             }
             catch (System.Exception excep)
@@ -426,12 +426,12 @@ namespace MobileID
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
             }
 
-            return functionReturnValue;
+            return iReturn;
         }
 
         private int DoLogonDisplay()
         {
-            int functionReturnValue = 1;
+            int iReturn = 1;
             Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 
             try
@@ -447,7 +447,7 @@ namespace MobileID
                     I = ReadLastUsername();
                     if (I != 0)
                     {
-                        return functionReturnValue;
+                        return iReturn;
                     }
                 }
 
@@ -458,7 +458,7 @@ namespace MobileID
                 {
                     m_bLogonError = true;
                     m_sLastError = "Logon cancelled.";
-                    return functionReturnValue;
+                    return iReturn;
                 }
 
                 if (Operators.CompareString(m_sUserName, "train", false) == 0 & Operators.CompareString(m_sPassword, "train", false) == 0)
@@ -467,7 +467,7 @@ namespace MobileID
                     m_bTraining = true;
                 }
 
-                functionReturnValue = 0;
+                iReturn = 0;
             }
             catch (System.Exception excep)
             {
@@ -476,7 +476,7 @@ namespace MobileID
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
             }
 
-            return functionReturnValue;
+            return iReturn;
         }
     }
 }

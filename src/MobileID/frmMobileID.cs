@@ -154,14 +154,14 @@ namespace MobileID
 
         private int ReadLastUsername()
         {
-            int functionReturnValue = 1;
+            int iReturn = 1;
             Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 
             try
             {
                 if (File.Exists(m_sPath + LAST_USERNAME_FILE))
                     m_sUserName = Strings.Trim(File.ReadAllText(m_sPath + LAST_USERNAME_FILE));
-                functionReturnValue = 0;
+                iReturn = 0;
             }
             catch (System.Exception excep)
             {
@@ -170,18 +170,18 @@ namespace MobileID
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
             }
 
-            return functionReturnValue;
+            return iReturn;
         }
 
         private int WriteFile(string sFile, ref byte[] baBuffer)
         {
-            int functionReturnValue = 1;
+            int iReturn = 1;
             Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
 
             try
             {
                 File.WriteAllBytes(sFile, baBuffer);
-                functionReturnValue = 0;
+                iReturn = 0;
             }
             catch (System.Exception excep)
             {
@@ -190,7 +190,7 @@ namespace MobileID
                 Microsoft.VisualBasic.CompilerServices.ProjectData.ClearProjectError();
             }
 
-            return functionReturnValue;
+            return iReturn;
         }
 
         private bool IsURLAvailable(string sURL)
