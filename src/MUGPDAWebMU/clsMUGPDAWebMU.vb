@@ -73,7 +73,7 @@ ErrorHandler:
     ''' When files are staged: copies the installer beside them with what it needs (this process
     ''' to wait for, the folder to update, sExecutable to start again) and returns its path.
     ''' </summary>
-    Public Function PrepForUpdate(ByVal sExecutable As String, ByRef bInstallMUandExit As Boolean, ByRef sDestinationDir As String) As Integer
+    Public Function PrepForUpdate(ByVal sExecutable As String, ByRef bInstallMUandExit As Boolean, ByRef sInstaller As String) As Integer
         On Error GoTo ErrorHandler
 
         Dim sStaging As String
@@ -83,9 +83,9 @@ ErrorHandler:
 
         If m_iNumFilesStaged > 0 Then
             sStaging = Path.Combine(m_sPath, STAGING_DIR)
-            sDestinationDir = Path.Combine(sStaging, INSTALLER)
-            File.Copy(Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), INSTALLER), sDestinationDir, True)
-            File.WriteAllLines(Path.ChangeExtension(sDestinationDir, "txt"), New String() { _
+            sInstaller = Path.Combine(sStaging, INSTALLER)
+            File.Copy(Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), INSTALLER), sInstaller, True)
+            File.WriteAllLines(Path.ChangeExtension(sInstaller, "txt"), New String() { _
                 "Process = " & Process.GetCurrentProcess().Id, _
                 "Target = " & m_sPath, _
                 "Executable = " & sExecutable})

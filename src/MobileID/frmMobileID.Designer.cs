@@ -346,13 +346,13 @@ namespace MobileID
             {
                 bool bInstallMUandExit;
                 int I;
-                string sDestinationDir;
+                string sInstaller;
                 Microsoft.VisualBasic.MsgBoxResult iAnswer;
                 int iNumFilesUpdated;
                 MUGPDAWebMU.clsMUGPDAWebMU oMU = new MUGPDAWebMU.clsMUGPDAWebMU();
 
                 bInstallMUandExit = false;
-                sDestinationDir = "";
+                sInstaller = "";
                 iNumFilesUpdated = 0;
 
                 if (Operators.CompareString(m_sMUURL, "", false) == 0)
@@ -391,7 +391,7 @@ namespace MobileID
 
                 m_oJalmeLio.DisplayStatus(this.Text, "Preparing for update");
 
-                I = oMU.PrepForUpdate(m_sExecutable, ref bInstallMUandExit, ref sDestinationDir);
+                I = oMU.PrepForUpdate(m_sExecutable, ref bInstallMUandExit, ref sInstaller);
                 if (I != 0)
                 {
                     m_sLastError = oMU.LastError();
@@ -413,7 +413,7 @@ namespace MobileID
                     m_bUpdater = true;
 
                     bExitApp = true;
-                    Process.Start(sDestinationDir, "");
+                    Process.Start(sInstaller, "");
                 }
 
                 iReturn = 0;
