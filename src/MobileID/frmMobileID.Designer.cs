@@ -22,7 +22,6 @@ namespace MobileID
                 byte[] baBuffer = null;
                 bool bFileExists;
                 int I;
-                System.IO.FileStream oStream;
                 LordaRel.clsConfigData oConfigData;
                 MUGPDAWebFIO.clsMUGPDAWebFIO oFio;
 
