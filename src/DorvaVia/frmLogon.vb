@@ -337,7 +337,7 @@ PROC_ERR:
             End If
             ' Every row gets an item, blank ones too, so the combo index always equals the row
             ' number used to index m_sSiteData.
-            cboSite.Items.Insert(Index, (sValue))
+            cboSite.Items.Insert(Index, sValue)
         Next Index
         cboSite.SelectedIndex = 0
 
@@ -393,12 +393,8 @@ PROC_ERR:
                 txtPassword.Text = ""
                 m_iFailures = m_iFailures + 1
 
-                Dim sMessage As String
-
-                sMessage = "Unable to logon. Please verify Username and Password"
-
                 m_oJalmeLio.HideStatus()
-                MsgBox(sMessage, MsgBoxStyle.OkOnly, Me.Text)
+                MsgBox("Unable to logon. Please verify Username and Password", MsgBoxStyle.OkOnly, Me.Text)
 
                 Exit Sub
 
