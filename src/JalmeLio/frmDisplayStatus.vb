@@ -34,10 +34,10 @@ Partial Public Class frmDisplayStatus
         Dim lResultWidth As Long
         Dim lResultHeight As Long
 
-        Dim oRENSAFENDisplayForm As New MUGPDADisplayForm.clsMUGPDADisplayForm
+        Dim oDisplayForm As New MUGPDADisplayForm.clsMUGPDADisplayForm
 
         ' Arguments go Y before X and height before width; swapping them transposes the layout.
-        oRENSAFENDisplayForm.GetWorkingDimensions(Me, lOffsetY, lOffsetX, lResultHeight, lResultWidth, Nothing)
+        oDisplayForm.GetWorkingDimensions(Me, lOffsetY, lOffsetX, lResultHeight, lResultWidth, Nothing)
 
         pBorder.Top = lOffsetY
         pBorder.Height = lResultHeight
