@@ -46,7 +46,7 @@ Partial Public Class frmFingerVerifyResponse
             lblMatch.Text = "Prints Match"
             lblMatch.ForeColor = System.Drawing.Color.Green
             lblMatch.Visible = True
-            If m_oBitmap Is Nothing = False Then
+            If m_oBitmap IsNot Nothing Then
                 Dim iScaledHeight As Long
                 Dim iScaledWidth As Long
                 Dim dScale As Double
@@ -97,13 +97,13 @@ DisplayInitError:
 
     Private Sub PlaceControls()
 
-        Dim clsDisplayForm As MUGPDADisplayForm.clsMUGPDADisplayForm
+        Dim oDisplayForm As MUGPDADisplayForm.clsMUGPDADisplayForm
         Dim lTop As Long
         Dim lLeft As Long
         Dim lHeight As Long
         Dim lWidth As Long
-        clsDisplayForm = New MUGPDADisplayForm.clsMUGPDADisplayForm
-        clsDisplayForm.GetWorkingDimensions(Me, lTop, lLeft, lHeight, lWidth, InputPanel1)
+        oDisplayForm = New MUGPDADisplayForm.clsMUGPDADisplayForm
+        oDisplayForm.GetWorkingDimensions(Me, lTop, lLeft, lHeight, lWidth, InputPanel1)
 
         ' set the button 8 from the left
         btnOK.Left = lLeft + 8
