@@ -232,7 +232,7 @@ btnOK_Click_Error:
 
     End Sub
 
-    Private Sub frmFingerImport_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub frmFingerSelect_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
 
         InputPanel1.Enabled = m_bInputPanelEnabled
 
@@ -315,7 +315,7 @@ SelectHand_Error:
 
     Private Function SelectFinger(ByVal sFinger As String) As Integer
 
-        On Error GoTo SelectHand_Error
+        On Error GoTo SelectFinger_Error
 
         '================================================================
         Dim oFinger As Windows.Forms.PictureBox
@@ -374,7 +374,7 @@ SelectHand_Error:
 
         Return 0
 
-SelectHand_Error:
+SelectFinger_Error:
         m_sLastError = Me.Name & ".SelectHand: " & Err.Number & " - " & Err.Description
         Return SelectFinger
     End Function
@@ -470,7 +470,6 @@ SetLimitedFingers_Error:
         oPB = CType(sender, System.Windows.Forms.PictureBox)
 
         If oPB.BackColor <> m_oUnavailableColor Then
-            oPB = CType(sender, System.Windows.Forms.PictureBox)
             ' The finger code is taken from the control name after "pb", for example "pbLI" gives
             ' "LI". Renaming these picture boxes breaks selection.
             sFinger = Mid(oPB.Name, 3)
