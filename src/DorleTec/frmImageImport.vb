@@ -5,7 +5,7 @@ Imports System.Drawing.Imaging
 Imports MUGPDAIFImportUI
 
 ''' <summary>
-''' Modal capture form. Each worker function returns 0 on success and 1 (SUB_NAME) on failure, with
+''' Modal capture form. Each worker function returns 0 on success and 1 (FAILURE) on failure, with
 ''' the message left in m_sLastError for the caller to show.
 ''' </summary>
 Public Class frmImageImport
@@ -355,7 +355,7 @@ Public Class frmImageImport
         On Error GoTo ErrorHandler
         Dim sStep As String = "begin"
 
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
         Dim iRet As Integer
 
         'first set the title of the screen based upon device
@@ -388,7 +388,7 @@ Public Class frmImageImport
         iRet = DisableButtons()
         If iRet <> 0 Then
             m_oJalmeLio.HideStatus()
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         sStep = "initcam"
@@ -396,7 +396,7 @@ Public Class frmImageImport
         If iRet <> 0 Then
             m_oJalmeLio.HideStatus()
             m_sLastError = "Mugshot Camera Initialization failed - " & vbNewLine & vbNewLine & m_sLastError
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         'enable buttons for capture
@@ -404,7 +404,7 @@ Public Class frmImageImport
         iRet = EnableButtons()
         If iRet <> 0 Then
             m_oJalmeLio.HideStatus()
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         'hide status
@@ -417,7 +417,7 @@ ErrorHandler:
         'oops!
         m_oJalmeLio.HideStatus()
         m_sLastError = "frmImageImport.DisplayInit (" & sStep & ": " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
     ''' <summary>
@@ -462,7 +462,7 @@ ErrorHandler:
     Private Function DisableButtons() As Integer
         On Error GoTo ErrorHandler
 
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
 
         btnAction.Enabled = False
         btnOK.Enabled = False
@@ -473,13 +473,13 @@ ErrorHandler:
 ErrorHandler:
         'oops!
         m_sLastError = "frmImageImport.DisableButtons: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
     Private Function EnableButtons() As Integer
         On Error GoTo ErrorHandler
 
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
 
         btnAction.Text = "Capture"
         btnAction.Enabled = True
@@ -492,7 +492,7 @@ ErrorHandler:
 ErrorHandler:
         'oops!
         m_sLastError = "frmImageImport.EnableButtons: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
     ''' <summary>
@@ -501,7 +501,7 @@ ErrorHandler:
     Private Function InitCamera() As Integer
         On Error GoTo ErrorHandler
 
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
 
         'set initialized flag
         m_bCameraInited = True
@@ -512,7 +512,7 @@ ErrorHandler:
         'oops!
         m_sLastError = "frmImageImport.InitCamera: Error while initializing the camera - please reboot if the problem persists." & vbNewLine & vbNewLine & _
             Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 #End Region
 
@@ -523,7 +523,7 @@ ErrorHandler:
     ''' </summary>
     Private Function DeInitCamera() As Integer
         On Error GoTo ErrorHandler
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
 
         'set flags to cancelled!
         m_bCancelled = True
@@ -546,7 +546,7 @@ ErrorHandler:
         'oops!
         m_sLastError = "frmImageImport.DeInitCamera: Error while deinitializing the camera - please reboot if the problem persists." & vbNewLine & vbNewLine & _
             Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 #End Region
 
@@ -554,12 +554,12 @@ ErrorHandler:
     Private Function DoAction() As Integer
         On Error GoTo ErrorHandler
 
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
         Dim iRet As Integer
 
         'just call display image capture
         iRet = DisplayImageCapture()
-        If iRet <> 0 Then Return SUB_NAME
+        If iRet <> 0 Then Return FAILURE
 
         Return 0
 
@@ -567,7 +567,7 @@ ErrorHandler:
         'oops!
         m_oJalmeLio.HideStatus()
         m_sLastError = "frmImageImport.btnAction_Click: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
     ''' <summary>
@@ -576,7 +576,7 @@ ErrorHandler:
     ''' </summary>
     Private Function DisplayImageCapture() As Integer
 
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
         On Error GoTo ErrorHandler
         Dim sStep As String = "begin"
         Dim oCaptureDialog As New Microsoft.WindowsMobile.Forms.CameraCaptureDialog
@@ -630,7 +630,7 @@ ErrorHandler:
             sStep = "disimage"
             iRet = DisplayImage(m_sPath + sFN)
             If iRet <> 0 Then
-                Return SUB_NAME
+                Return FAILURE
             End If
         End If
 
@@ -638,7 +638,7 @@ ErrorHandler:
 ErrorHandler:
         'oops!
         m_sLastError = "frmImageImport.DisplayImageCapture (" & sStep & "): " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
     ''' <summary>
@@ -646,12 +646,12 @@ ErrorHandler:
     ''' saved as m_sFileName.bmp, the only file SaveMugshot works from.
     ''' </summary>
     Private Function DisplayImage(ByRef sImagePath As String) As Integer
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
         On Error GoTo ErrorHandler
 
         If System.IO.File.Exists(sImagePath) = False Then
             m_sLastError = "File not Found: " & sImagePath
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         'get image and rotate
@@ -694,7 +694,7 @@ ErrorHandler:
 ErrorHandler:
         'oops!
         m_sLastError = "frmImageImport.DisplayImage: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 #End Region
 
@@ -793,20 +793,20 @@ ErrorHandler:
     Private Function WriteCameraImageToFile() As Integer
         On Error GoTo ErrorHandler
 
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
 
         'now check to ensure that the write was successful
         If System.IO.File.Exists(m_sFileName + ".bmp") = False Then
             m_oJalmeLio.HideStatus()
             m_sLastError = "Bmp writing failed.  Bmp file does not exist."
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         Return 0
 
 ErrorHandler:
         m_sLastError = "frmImageImport.WriteCameraImageToFile: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 
     ''' <summary>
@@ -816,7 +816,7 @@ ErrorHandler:
     ''' </summary>
     Private Function SaveMugshot() As Integer
         On Error GoTo ErrorHandler
-        Const SUB_NAME As Integer = 1
+        Const FAILURE As Integer = 1
         Dim iRet As Integer
         Dim oFileStream As System.IO.FileStream
         Dim oMUGPDAImageConvert As New MUGPDAImageConvert.clsMUGPDAImageConvert
@@ -841,7 +841,7 @@ ErrorHandler:
         iRet = WriteCameraImageToFile()
         If iRet <> 0 Then
             m_oJalmeLio.HideStatus()
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         'Call DeInitCamera() to deinit
@@ -862,13 +862,13 @@ ErrorHandler:
         If iRet <> 0 Then
             m_oJalmeLio.HideStatus()
             m_sLastError = oMUGPDAImageConvert.LastError
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         If System.IO.File.Exists(m_sFileName + "." & sImageType) = False Then
             m_oJalmeLio.HideStatus()
             m_sLastError = sImageType & " conversion failed.  " & sImageType & " file does not exist."
-            Return SUB_NAME
+            Return FAILURE
         End If
 
         'if compress is on, compress to .cmp file
@@ -880,12 +880,12 @@ ErrorHandler:
             If iRet <> 0 Then
                 m_oJalmeLio.HideStatus()
                 m_sLastError = oMUGPDAHuffman.LastError
-                Return SUB_NAME
+                Return FAILURE
             End If
             If System.IO.File.Exists(m_sFileName + "." & sImageType & ".cmp") = False Then
                 m_oJalmeLio.HideStatus()
                 m_sLastError = "Image Compression failed.  Compressed file does not exist."
-                Return SUB_NAME
+                Return FAILURE
             End If
         End If
 
@@ -929,7 +929,7 @@ ErrorHandler:
             If iRet <> 0 Then
                 m_oJalmeLio.HideStatus()
                 m_sLastError = oMUGPDACommXML.LastError
-                Return SUB_NAME
+                Return FAILURE
             End If
         End If
 
@@ -941,7 +941,7 @@ ErrorHandler:
         ' Releases the file if the failure came after the stream was opened.
         If oFileStream Is Nothing = False Then oFileStream.Close()
         m_sLastError = "frmImageImport.SaveMugshot: " & Err.Number & " - " & Err.Description
-        Return SUB_NAME
+        Return FAILURE
     End Function
 #End Region
 
