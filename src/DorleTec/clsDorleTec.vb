@@ -333,11 +333,11 @@ Public Class clsDorleTec
     ''' them there.
     ''' </summary>
     Public Function Display() As Boolean Implements clsIFImportUI.Display
-        Dim m_frmImageImport As frmImageImport = New frmImageImport
+        Dim oForm As frmImageImport = New frmImageImport
         Dim bReturn As Boolean = False
 
 
-        With m_frmImageImport
+        With oForm
             .CommURL = m_sCommURL
             .SQLServer = m_sSQLServer
             .DSN = m_sDSN
@@ -376,7 +376,7 @@ Public Class clsDorleTec
 
         End With
         ' This only drops the local reference. The form is not kept between calls.
-        m_frmImageImport = Nothing
+        oForm = Nothing
 
         Return bReturn
     End Function
