@@ -843,7 +843,7 @@ WriteCameraImageToFile_Error:
         On Error GoTo SaveFingerprint_Error
 
         Dim iReturn As Integer
-        Dim sImage() As Byte
+        Dim oImageBytes() As Byte
         Dim oImageFile As System.IO.FileStream
         Dim oCommXML As MUGPDACommXML.clsMUGPDACommXML
         Dim oHuffman As MUGPDAHuffman.clsMUGPDAHuffman
@@ -930,14 +930,14 @@ WriteCameraImageToFile_Error:
         End If
 
         ' The upper bound is Length - 1, so the array holds exactly the file's length.
-        ReDim sImage(oImageFile.Length - 1)
-        oImageFile.Read(sImage, 0, oImageFile.Length)
+        ReDim oImageBytes(oImageFile.Length - 1)
+        oImageFile.Read(oImageBytes, 0, oImageFile.Length)
         oImageFile.Close()
 
         ' In return mode nothing is sent. The bytes and the chosen finger code are left in
         ' ImageByteArray and Finger for the caller.
         If m_bReturnImageByteArrayToCaller Then    'Return fingerprint info
-            m_oImageByteArray = sImage
+            m_oImageByteArray = oImageBytes
             m_sFinger = oCode.Code
         ElseIf Not m_bReturnImageByteArrayToCaller Then
             m_oJalmeLio.DisplayStatus(Me.Text, "Sending Print to Database")
@@ -952,7 +952,7 @@ WriteCameraImageToFile_Error:
                 .DBPassword = m_sDBPassword
                 ' The finger code and file extension go with the bytes so the receiver knows which
                 ' finger and which format they are.
-                iReturn = .EnrollFingerprint(m_sSite, m_sSI_ID, m_sUserName, m_sTop_D_ID, m_sParent_D_ID, m_sD_ID, m_sTop_R_ID, m_sParent_R_ID, m_sR_ID, m_sF_ID, m_sFI_ID, oCode.Code, sImageExtension, sImage)
+                iReturn = .EnrollFingerprint(m_sSite, m_sSI_ID, m_sUserName, m_sTop_D_ID, m_sParent_D_ID, m_sD_ID, m_sTop_R_ID, m_sParent_R_ID, m_sR_ID, m_sF_ID, m_sFI_ID, oCode.Code, sImageExtension, oImageBytes)
             End With
 
             If iReturn <> 0 Then
