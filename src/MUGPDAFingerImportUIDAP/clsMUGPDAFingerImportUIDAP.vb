@@ -269,10 +269,8 @@ Public Class clsMUGPDAFingerImportUIDAP
     ''' </summary>
     Public Function Display() As Boolean Implements MUGPDAIFImportUI.clsIFImportUI.Display
         Dim oForm As frmFingerImport
-        Dim bRetVal As Boolean
         Dim bSuccess As Boolean
         oForm = New frmFingerImport
-        bRetVal = True
         With oForm
             ' Every setting is assigned before .Display(). Anything assigned after that call
             ' returns could not affect the dialog it ran.
