@@ -14,7 +14,7 @@ Imports Microsoft.WindowsCE.Forms
 Public Class frmFingerImport
 
     'Save Fingerprint parameters
-    Private m_sPath As String = System.IO.Path.GetDirectoryName([System].Reflection.Assembly.GetExecutingAssembly().Location) & System.IO.Path.DirectorySeparatorChar
+    Private m_sPath As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location) & System.IO.Path.DirectorySeparatorChar
     Private m_sFileName As String = m_sPath & "MUGPDAFinger"
     Private m_oSensorDesc As FingerPrintUsb.SensorDescr
     Private m_oPaintCode As MUGPDAFingerImportUIDAPLl.clsMUGPDAFingerImportUIDAPLl
