@@ -3,7 +3,7 @@ Imports System.Reflection
 Public Class clsImportUI
   Implements MUGPDAIFImportUI.clsIFImportUI
   ''' <summary>
-  ''' The folder of this assembly's code base, with a trailing backslash so a file name can be
+  ''' The folder of this assembly's file, with a trailing directory separator so a file name can be
   ''' appended directly.
   ''' </summary>
   Private m_sPath As String = Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location) & Path.DirectorySeparatorChar
