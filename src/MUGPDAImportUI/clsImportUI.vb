@@ -471,7 +471,7 @@ Public Class clsImportUI
 ErrorHandler:
     ' Any runtime error in Display ends here, is shown with its number and text, and makes Display
     ' return False.
-    MsgBox("Error (clsImportUI.Display): " & CStr(Err.Number) & " - " & Err.Description)
+    MsgBox("Error (clsImportUI.Display): " & Err.Number & " - " & Err.Description)
     Return False
   End Function
 
