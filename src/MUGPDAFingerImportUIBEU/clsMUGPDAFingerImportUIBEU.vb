@@ -1,6 +1,5 @@
 ''' <summary>
-''' BEU finger capture. The suite holds no capture of its own for this device, so this plug-in is the
-''' USB-sensor finger capture of the DAP plug-in, unchanged.
+''' BEU finger capture: the USB-sensor finger capture of the DAP plug-in, unchanged.
 ''' </summary>
 Public Class clsMUGPDAFingerImportUIBEU
     Inherits MUGPDAFingerImportUIDAP.clsMUGPDAFingerImportUIDAP
