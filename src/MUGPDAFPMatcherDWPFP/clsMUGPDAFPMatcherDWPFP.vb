@@ -286,18 +286,14 @@ ErrHand:
         ' are put back before returning, so later verifications still use the earlier enrollment.
         iReturn = LoadTemplateFromFile(sFileName1)
         If iReturn <> 0 Then
-            m_sFPTemplate = sEnrolledTemplate
-            m_bFingerEnrolled = bFingerEnrolled
-            If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), sbErrorMsg, lErrorMsgLength)
+            RestoreEnrollment(sEnrolledTemplate, bFingerEnrolled)
             Return lReturn
         End If
 
         ' No enrollment check is needed here, because the load above sets the enrolled state.
         iReturn = LoadFileToBuffer(sFileName2, sPassData)
         If iReturn <> 0 Then
-            m_sFPTemplate = sEnrolledTemplate
-            m_bFingerEnrolled = bFingerEnrolled
-            If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), sbErrorMsg, lErrorMsgLength)
+            RestoreEnrollment(sEnrolledTemplate, bFingerEnrolled)
             Return lReturn
         End If
 
@@ -305,9 +301,7 @@ ErrHand:
         sbFPTemplate.Capacity = m_iMaxTemplateSize
 
         iReturn = DWPFP_MatchNextTemplate(sbFPTemplate, sbErrorMsg, lErrorMsgLength)
-        m_sFPTemplate = sEnrolledTemplate
-        m_bFingerEnrolled = bFingerEnrolled
-        If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), sbErrorMsg, lErrorMsgLength)
+        RestoreEnrollment(sEnrolledTemplate, bFingerEnrolled)
         If iReturn < 0 Then
             m_sLastError = "Error verifying templates: " & sbErrorMsg.ToString()
             Return lReturn
@@ -318,13 +312,24 @@ ErrHand:
 
         Return 0
 ErrHand:
-        m_sFPTemplate = sEnrolledTemplate
-        m_bFingerEnrolled = bFingerEnrolled
-        If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), sbErrorMsg, lErrorMsgLength)
+        RestoreEnrollment(sEnrolledTemplate, bFingerEnrolled)
         m_sLastError = "Error (clsMUGPDAFPMatcherDWPFP.VerifyTemplatesFromFiles): " & Err.Number & " - " & Err.Description
         Return lReturn
     End Function
 
+
+    ''' <summary>
+    ''' Puts back the enrolled template and its flag after VerifyTemplatesFromFiles loaded others,
+    ''' and makes that template the native matcher's reference again. Its own message buffer keeps
+    ''' the caller's error text.
+    ''' </summary>
+    Private Sub RestoreEnrollment(ByVal sEnrolledTemplate As String, ByVal bFingerEnrolled As Boolean)
+        Dim lErrorMsgLength As Long = m_lErrorMsgLength
+
+        m_sFPTemplate = sEnrolledTemplate
+        m_bFingerEnrolled = bFingerEnrolled
+        If m_bFingerEnrolled Then DWPFP_ResetMatcher(New System.Text.StringBuilder(m_sFPTemplate, m_iMaxTemplateSize), New System.Text.StringBuilder(New String(ChrW(0), CType(lErrorMsgLength, Integer))), lErrorMsgLength)
+    End Sub
 
     Private Function MakeTemplate(ByVal sFileName As String, ByRef sFPTemplate As String) As Integer
         Dim iReturn As Integer
