@@ -20,17 +20,18 @@ Public Class clsJalmeLio
 
             Dim lLeft As Long
             Dim lTop As Long
+            Dim oArea As System.Drawing.Rectangle = Screen.PrimaryScreen.WorkingArea
 
             ' Centred in the working area, which may start past a taskbar. The division gives a
             ' Double that is rounded into Long, e.g. 0 + (240 - 150) / 2 = 45.
-            lLeft = Screen.PrimaryScreen.WorkingArea.Left + (Screen.PrimaryScreen.WorkingArea.Width - m_frmDisplayStatus.Width) / 2
-            lTop = Screen.PrimaryScreen.WorkingArea.Top + (Screen.PrimaryScreen.WorkingArea.Height - m_frmDisplayStatus.Height) / 2
+            lLeft = oArea.Left + (oArea.Width - m_frmDisplayStatus.Width) / 2
+            lTop = oArea.Top + (oArea.Height - m_frmDisplayStatus.Height) / 2
 
             ' Clamp so a form larger than the working area keeps its top-left edge inside it.
-            If lLeft < Screen.PrimaryScreen.WorkingArea.Left Then lLeft = Screen.PrimaryScreen.WorkingArea.Left
+            If lLeft < oArea.Left Then lLeft = oArea.Left
             m_frmDisplayStatus.Left = lLeft
 
-            If lTop < Screen.PrimaryScreen.WorkingArea.Top Then lTop = Screen.PrimaryScreen.WorkingArea.Top
+            If lTop < oArea.Top Then lTop = oArea.Top
             m_frmDisplayStatus.Top = lTop
 
         End If
